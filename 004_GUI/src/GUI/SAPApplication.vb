@@ -726,9 +726,43 @@ Namespace GUI
 #End Region
     End Class
 
+    ''' <summary>
+    ''' Sends an application as one mail: its XML, found under the storage folder by its file name,
+    ''' and the CAB file of each of its documents from the working folder.
+    ''' </summary>
     Public Class SAPPackage
+        Inherits RSObject
 
+        Private m_strWorkingFolder As String
 
+        Public Sub New(v_strErrorLogDirectory As String, v_strWorkingFolder As String)
+            MyBase.New(v_strErrorLogDirectory, "Resolution.SAP.Packager")
+            m_strWorkingFolder = v_strWorkingFolder
+        End Sub
+
+        ''' <summary>
+        ''' The server is "host" or "host:port". Returns cr_Success only when the mail was accepted.
+        ''' </summary>
+        Public Function Send(v_objApplication As SAPApplication, v_strStorageFolder As String, v_strTo As String, v_strFrom As String, v_strUID As String, v_strSMTPServer As String) As SMTPEMail.ClassResult
+            Try
+                Dim objMessage As New System.Net.Mail.MailMessage(v_strFrom, v_strTo, "{" & v_strUID & "}", "Capture submission {" & v_strUID & "}")
+                For Each strXML As String In System.IO.Directory.GetFiles(v_strStorageFolder, v_objApplication.XMLFileName, System.IO.SearchOption.AllDirectories)
+                    objMessage.Attachments.Add(New System.Net.Mail.Attachment(strXML))
+                Next
+                For intIndex As Integer = 0 To v_objApplication.DocumentCount - 1
+                    objMessage.Attachments.Add(New System.Net.Mail.Attachment(System.IO.Path.Combine(m_strWorkingFolder, v_objApplication.DocumentCABFilename(intIndex))))
+                Next
+                Dim strServer() As String = v_strSMTPServer.Split(":"c)
+                Dim objClient As New System.Net.Mail.SmtpClient(strServer(0))
+                If strServer.Length > 1 Then objClient.Port = CInt(strServer(1))
+                objClient.Send(objMessage)
+                objMessage.Dispose()
+                Return SMTPEMail.ClassResult.cr_Success
+            Catch ex As Exception
+                ErrorMessage = ex.ToString
+                Return SMTPEMail.ClassResult.cr_Error
+            End Try
+        End Function
     End Class
 
     Public Class SMTPEMail
@@ -736,6 +770,51 @@ Namespace GUI
         ''different process types.  For example,
         ''the smtp servers, and to/from/cc/bcc addresses
 
+        Public Enum ClassResult
+            cr_Success = 1
+            cr_Error = -1
+        End Enum
+
+        Private m_strErrorLogDirectory As String
+        Private m_strApplicationName As String
+        Private m_strCABARCDirectory As String
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(v_strErrorLogDirectory As String, v_strApplicationName As String, v_strCABARCDirectory As String)
+            m_strErrorLogDirectory = v_strErrorLogDirectory
+            m_strApplicationName = v_strApplicationName
+            m_strCABARCDirectory = v_strCABARCDirectory
+        End Sub
+
+        Public Function GetCABFileName(v_strFileName As String) As String
+            Return System.IO.Path.ChangeExtension(SAPApplication.CheckDocumentName(System.IO.Path.GetFileName(v_strFileName)), ".CAB")
+        End Function
+
+        ''' <summary>
+        ''' CAB files are made in the CAB tool's folder, which the package is sent from.
+        ''' </summary>
+        Public Function GetCABFileFullPath(v_strFileName As String) As String
+            Return System.IO.Path.Combine(m_strCABARCDirectory, GetCABFileName(v_strFileName))
+        End Function
+
+        ''' <summary>
+        ''' Runs "cabarc N cabfile file" in the CAB tool's folder. Returns 1 when the CAB file was
+        ''' made, else the tool's exit code, or -1 when it could not run; failures go to the error log.
+        ''' </summary>
+        Public Function CreateCABFile(v_strCABFullPath As String, v_strFileName As String) As Long
+            Try
+                Dim objProcess As Process = Process.Start(New ProcessStartInfo(System.IO.Path.Combine(m_strCABARCDirectory, "cabarc"), "N """ & v_strCABFullPath & """ """ & v_strFileName & """") With {.UseShellExecute = False})
+                objProcess.WaitForExit()
+                If objProcess.ExitCode = 0 AndAlso System.IO.File.Exists(v_strCABFullPath) Then Return 1
+                Call New RSObject(m_strErrorLogDirectory, m_strApplicationName).WriteError("cabarc exited " & objProcess.ExitCode & " for " & v_strFileName)
+                Return objProcess.ExitCode
+            Catch ex As Exception
+                Call New RSObject(m_strErrorLogDirectory, m_strApplicationName).WriteError(ex.ToString)
+                Return -1
+            End Try
+        End Function
     End Class
 
 End Namespace

@@ -805,7 +805,7 @@ Public Class functions
     Private Function addDetails(ByVal v_field As String, ByRef r_objDataReader As OleDb.OleDbDataReader)
         Try
             If r_objDataReader.Item(v_field).ToString <> "" Then
-                m_objSAPApplication.Item(v_field) = r_objDataReader.Item(v_field).ToString
+                m_objSAPApplication.ApplicationDetails(v_field) = r_objDataReader.Item(v_field).ToString
             End If
         Catch ex As Exception
             Tracer.Trace("Adding " & v_field & ". Field name does not match XML field. " & ex.Message, True)
@@ -819,7 +819,7 @@ Public Class functions
     Private Function addDetails(ByVal v_DBfield As String, ByRef r_objDataReader As OleDb.OleDbDataReader, ByRef r_xmlfield As String)
         Try
             If r_objDataReader.Item(v_DBfield).ToString <> "" Then
-                m_objSAPApplication.Item(r_xmlfield) = r_objDataReader.Item(v_DBfield).ToString
+                m_objSAPApplication.ApplicationDetails(r_xmlfield) = r_objDataReader.Item(v_DBfield).ToString
             End If
         Catch ex As Exception
             Tracer.Trace("Trying to add database field: " & v_DBfield & " to XML field: " & r_xmlfield & " " & ex.Message, True)

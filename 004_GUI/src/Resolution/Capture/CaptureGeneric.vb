@@ -3,7 +3,7 @@ Option Explicit On
 Imports Microsoft.VisualBasic
 Imports System.Configuration
 Imports System
-Imports Resolution.Error.ResolutionError
+Imports GUI.ResolutionError
 Imports System.Windows.Forms.Application
 Imports System.Security.Cryptography
 Imports System.Text
@@ -31,11 +31,11 @@ Module CaptureGeneric
             Exit Sub
         End If
 
-        Dim frmMain As mainform
+        Dim frmMain As GUI.mainform
 
         Select Case g_CodeVersion
             Case "1.0", "1.3", "1.2", "1.4"
-                frmMain = New mainform
+                frmMain = New GUI.mainform
                 frmMain.ShowDialog()
                 Application.Exit()
 

@@ -549,7 +549,7 @@ Public Class mainform
         Dim imageReference As String
 
         Dim sapdoc As SAPPackage
-        Dim emailresult As Resolution.Common.SMTPEMail.ClassResult
+        Dim emailresult As SMTPEMail.ClassResult
 
         Dim strSMTP As String
         Dim v_sendtoEmail As String
