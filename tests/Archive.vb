@@ -22,9 +22,13 @@ INSERT INTO archive (serialnumber, is_fullplans, APP_SURNAME, created, imagerefe
   VALUES ('1003', -1, 'Brown', '2026-12-04 12:00:00', '1003-1.tif');
 "
 
-    ''' <summary>Runs SQL on the database and returns what sqlite3 prints (rows as a|b|c lines).</summary>
     Public Function Sql(text As String) As String
-        Dim info As New ProcessStartInfo("sqlite3", """" & Path & """") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        Return Run(Path, text)
+    End Function
+
+    ''' <summary>Runs SQL on a database file and returns what sqlite3 prints (rows as a|b|c lines).</summary>
+    Public Shared Function Run(database As String, text As String) As String
+        Dim info As New ProcessStartInfo("sqlite3", """" & database & """") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
         Using tool = Process.Start(info)
             tool.StandardInput.Write(text)
             tool.StandardInput.Close()
@@ -33,4 +37,12 @@ INSERT INTO archive (serialnumber, is_fullplans, APP_SURNAME, created, imagerefe
             Return output.Trim()
         End Using
     End Function
+
+    ''' <summary>Makes a copy of the program's metadata database, changed by the SQL, the one in use.</summary>
+    Public Shared Sub UseMetaData(changes As String)
+        Dim copy = IO.Path.Combine(NewFolder(), "metadata.mdb")
+        File.Copy("metadata.mdb", copy)
+        Run(copy, changes)
+        SetSetting("Capture.MetaDataBase.Location", copy)
+    End Sub
 End Class
