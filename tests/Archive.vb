@@ -28,7 +28,7 @@ INSERT INTO archive (serialnumber, is_fullplans, APP_SURNAME, created, imagerefe
 
     ''' <summary>Runs SQL on a database file and returns what sqlite3 prints (rows as a|b|c lines).</summary>
     Public Shared Function Run(database As String, text As String) As String
-        Dim info As New ProcessStartInfo("sqlite3", """" & database & """") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        Dim info As New ProcessStartInfo("sqlite3", "-cmd "".timeout 5000"" """ & database & """") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
         Using tool = Process.Start(info)
             tool.StandardInput.Write(text)
             tool.StandardInput.Close()

@@ -5,6 +5,7 @@ Public Class MainWindowTests
         SetSetting("Resolution.Verbose", "False")
         SetSetting("Capture.DefaultDatabaseLocation", Path.Combine(NewFolder(), "missing.mdb"))
         SetSetting("Capture.ChooseDataBase", "True")
+        SetSetting("Capture.Version", "1.3")
 
         Using form As New GUI.mainform
             form.Show()

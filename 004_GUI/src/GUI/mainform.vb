@@ -486,8 +486,9 @@ Public Class mainform
     End Sub
 
     ''' <summary>
-    ''' Version 1.2 path: adds each archive row's image as a document with its details, then writes
-    ''' the XML under the serial's output folder.
+    ''' Version 1.2 path: makes a CAB file of each archive row's image and adds it as a document with
+    ''' its details, writes the XML under the serial's output folder, then mails the package. Returns
+    ''' True only when the package was sent.
     ''' </summary>
     Private Function ProcessBCApplication(ByVal v_strserail As String, ByVal v_struid As String, ByRef IntNonProcessed As Integer, ByRef IntProcessed As Integer) As Boolean
         Dim r_strErr As String
@@ -508,6 +509,7 @@ Public Class mainform
         r_reader = v_Command.ExecuteReader(CommandBehavior.CloseConnection)
         r_strEmailErrorLocation = ConfigurationManager.AppSettings("Capture.EmailErrorLocation")
         r_strCABARCDirectory = ConfigurationManager.AppSettings("Capture.CABARCDirectory")
+        Dim l_objSMTPEMail As New SMTPEMail(r_strEmailErrorLocation, "Capture", r_strCABARCDirectory)
 
         While r_reader.Read()
             ' imagereference is appended directly to Capture.FileLocation, so that setting needs a
@@ -515,6 +517,8 @@ Public Class mainform
             r_strImageReference = m_strFileLocation & r_reader("imagereference")
             r_strImageName = Path.GetFileName(r_strImageReference)
             r_strCheckDocumentName = SAPApplication.CheckDocumentName(r_strImageName)
+            r_strErr = l_objSMTPEMail.GetCABFileFullPath(r_strImageReference)
+            v_interoperability = l_objSMTPEMail.CreateCABFile(r_strErr, r_strImageReference)
             If v_interoperability <> 1 Then
                 MsgBox("Error creating CAB file" & r_strErr & r_strImageReference)
                 Return False
@@ -528,6 +532,7 @@ Public Class mainform
             Try
 
                 ' ToString turns a DBNull column into an empty string.
+                m_objSAPApplication.DocumentDetails(r_strImageName, "CABFilename") = l_objSMTPEMail.GetCABFileName(r_strImageName)
                 m_objSAPApplication.DocumentDetails(r_strImageName, "DrawingNumber") = r_reader("drawingnumber").ToString
                 m_objSAPApplication.DocumentDetails(r_strImageName, "RevisionNumber") = r_reader("revisionnumber").ToString
                 m_objSAPApplication.DocumentDetails(r_strImageName, "SheetNumber") = r_reader("sheetnumber").ToString
@@ -565,6 +570,8 @@ Public Class mainform
         Dim l_storagelocation As String
         l_storagelocation = ConfigurationManager.AppSettings("Capture.Storage.Location")
 
+        ' Only a sent package counts as processed.
+        Return New SAPPackage(Application.StartupPath, r_strCABARCDirectory).Send(m_objSAPApplication, l_storagelocation, r_strsendtoEmail, r_strFromEmail, v_struid, l_smtpserver) = SMTPEMail.ClassResult.cr_Success
     End Function
 
 
