@@ -31,7 +31,11 @@ Module TestSupport
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    For Each dialog In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
-                                       texts.Add(AllText(dialog))
+                                       Try
+                                           texts.Add(AllText(dialog))
+                                       Catch ex As Exception
+                                           texts.Add(dialog.Text)
+                                       End Try
                                        dialog.Close()
                                    Next
                                End Sub
