@@ -40,7 +40,6 @@ Public Class MainWindowTests
     Public Sub ScanningStartsTheScanningProgramWithTheDatabaseAndWaits()
         Dim database = Path.Combine(NewFolder(), "scans.mdb")
         SetSetting("Capture.DefaultDatabaseLocation", database)
-        SetSetting("Capture.Pro.StartInfo.FileName", Path.GetFullPath("capturepro/capturepro"))
         File.Delete("capturepro.log")
         Using form As New GUI.mainform
             form.Show()
