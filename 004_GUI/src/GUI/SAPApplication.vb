@@ -745,18 +745,18 @@ Namespace GUI
         ''' </summary>
         Public Function Send(v_objApplication As SAPApplication, v_strStorageFolder As String, v_strTo As String, v_strFrom As String, v_strUID As String, v_strSMTPServer As String) As SMTPEMail.ClassResult
             Try
-                Dim objMessage As New System.Net.Mail.MailMessage(v_strFrom, v_strTo, "{" & v_strUID & "}", "Capture submission {" & v_strUID & "}")
-                For Each strXML As String In System.IO.Directory.GetFiles(v_strStorageFolder, v_objApplication.XMLFileName, System.IO.SearchOption.AllDirectories)
-                    objMessage.Attachments.Add(New System.Net.Mail.Attachment(strXML))
-                Next
-                For intIndex As Integer = 0 To v_objApplication.DocumentCount - 1
-                    objMessage.Attachments.Add(New System.Net.Mail.Attachment(System.IO.Path.Combine(m_strWorkingFolder, v_objApplication.DocumentCABFilename(intIndex))))
-                Next
-                Dim strServer() As String = v_strSMTPServer.Split(":"c)
-                Dim objClient As New System.Net.Mail.SmtpClient(strServer(0))
-                If strServer.Length > 1 Then objClient.Port = CInt(strServer(1))
-                objClient.Send(objMessage)
-                objMessage.Dispose()
+                Using objMessage As New System.Net.Mail.MailMessage(v_strFrom, v_strTo, "{" & v_strUID & "}", "Capture submission {" & v_strUID & "}")
+                    For Each strXML As String In System.IO.Directory.GetFiles(v_strStorageFolder, v_objApplication.XMLFileName, System.IO.SearchOption.AllDirectories)
+                        objMessage.Attachments.Add(New System.Net.Mail.Attachment(strXML))
+                    Next
+                    For intIndex As Integer = 0 To v_objApplication.DocumentCount - 1
+                        objMessage.Attachments.Add(New System.Net.Mail.Attachment(System.IO.Path.Combine(m_strWorkingFolder, v_objApplication.DocumentCABFilename(intIndex))))
+                    Next
+                    Dim strServer() As String = v_strSMTPServer.Split(":"c)
+                    Dim objClient As New System.Net.Mail.SmtpClient(strServer(0))
+                    If strServer.Length > 1 Then objClient.Port = CInt(strServer(1))
+                    objClient.Send(objMessage)
+                End Using
                 Return SMTPEMail.ClassResult.cr_Success
             Catch ex As Exception
                 ErrorMessage = ex.ToString
