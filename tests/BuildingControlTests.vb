@@ -37,7 +37,7 @@ INSERT INTO archive (serialnumber, is_buildingnotice, APP_SURNAME, commencement_
             Dim notice = XDocument.Load(Path.Combine(storage, "generatedoutput", "1007", "{NWC-999-1007}.XML")).Root
             Assert.Equal("", notice.Element("Details").Element("COMMENCEMENT_DATE").Value)
             Assert.Equal("1007_1.CAB", notice.Element("Document").Element("CABFilename").Value)
-            Assert.True(File.Exists(Path.Combine("cabarc", "1003-2.CAB")))
+            Assert.True(File.Exists(Path.Combine(Configuration.ConfigurationManager.AppSettings("Capture.WorkingFolder"), "1003-2.CAB")))
 
             Assert.Equal(2, mail.Messages.Count)
             Dim first = mail.Messages(0)

@@ -8,9 +8,10 @@ INSERT INTO archive (serialnumber, is_PlanningApplication, fld1, fld2, fld3, fld
 
     <Fact>
     Public Sub RunCaptureProcessTurnsTheTickedPlanningApplicationIntoItsXmlFiles()
-        Dim storage = NewFolder()
-        SetSetting("Capture.Storage.Location", storage)
-        SetSetting("LogDir", NewFolder())
+        UseShippedSettings()
+        Dim storage = Configuration.ConfigurationManager.AppSettings("Capture.Storage.Location")
+        Dim started = Now.AddSeconds(-1)
+        If Directory.Exists(storage) Then Directory.Delete(storage, True)
         Dim archive As New Archive(SecondApplication)
         Using form = ListTests.OpenOn(archive)
             form.RibbonButton3.PerformClick()
@@ -40,6 +41,7 @@ INSERT INTO archive (serialnumber, is_PlanningApplication, fld1, fld2, fld3, fld
             Assert.Equal("0|", archive.Sql("SELECT processed, SAS_Status FROM archive WHERE serialnumber = '1006'"))
             Assert.False(Directory.Exists(Path.Combine(storage, "GeneratedOutput", "1006")))
 
+            Assert.Contains(Directory.GetFiles(Configuration.ConfigurationManager.AppSettings("LogDir"), "*", SearchOption.AllDirectories), Function(f) File.GetLastWriteTime(f) >= started)
             Assert.Equal(2, form.DataGrid1.Rows.Count)
             Assert.Equal("1006", form.DataGrid1(1, 2))
             form.RibbonButton5.PerformClick()

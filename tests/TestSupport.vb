@@ -13,6 +13,16 @@ Module TestSupport
         config.AppSettings.Settings.Remove(key)
         config.AppSettings.Settings.Add(key, value)
         config.Save()
+        Reload()
+    End Sub
+
+    ''' <summary>Takes the settings as the program ships them: the App.exe.config that the build put beside App.exe.</summary>
+    Sub UseShippedSettings()
+        File.Copy("App.exe.config", AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, True)
+        Reload()
+    End Sub
+
+    Private Sub Reload()
         ConfigurationManager.RefreshSection("appSettings")
         ' Mono keeps the configuration it read first: drop it so that the saved file is read again.
         Dim system = GetType(ConfigurationManager).GetField("configSystem", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
