@@ -15,6 +15,8 @@ Namespace System.Data.OleDb
     Public Class OleDbConnection
         Private m_cn As SqliteConnection
         Public Property ConnectionString As String
+        ''' <summary>As in OleDb, a connection runs no other command while a reader is open on it.</summary>
+        Friend OpenReader As OleDbDataReader
 
         Shared Sub New()
             SqliteFunction.RegisterFunction(GetType(JetInStr))
@@ -63,6 +65,7 @@ Namespace System.Data.OleDb
 
         Public Sub Close()
             If m_cn IsNot Nothing Then m_cn.Close()
+            OpenReader = Nothing
         End Sub
 
         Public Sub Dispose()
@@ -141,6 +144,7 @@ Namespace System.Data.OleDb
         ''' <summary>The SQLite command: the SQL rewritten, the n-th ? bound to the n-th parameter.</summary>
         Friend Function Build() As SqliteCommand
             Dim marks As Integer
+            If Connection.OpenReader IsNot Nothing Then Throw New InvalidOperationException("There is already an open DataReader associated with this Connection which must be closed first.")
             Dim cmd As New SqliteCommand(JetSql.Translate(CommandText, marks), Connection.Sqlite)
             If m_tx IsNot Nothing Then cmd.Transaction = m_tx.Tx
             For i As Integer = 1 To marks
@@ -161,7 +165,8 @@ Namespace System.Data.OleDb
 
         Public Function ExecuteReader(ByVal behavior As CommandBehavior) As OleDbDataReader
             Dim cmd As SqliteCommand = Build()
-            Return New OleDbDataReader(cmd, cmd.ExecuteReader(behavior))
+            Connection.OpenReader = New OleDbDataReader(cmd, cmd.ExecuteReader(behavior), Connection)
+            Return Connection.OpenReader
         End Function
 
         Public Sub Dispose()
@@ -175,10 +180,12 @@ Namespace System.Data.OleDb
     Public Class OleDbDataReader
         Private ReadOnly m_cmd As SqliteCommand
         Private ReadOnly m_rd As SqliteDataReader
+        Private ReadOnly m_cn As OleDbConnection
 
-        Friend Sub New(ByVal cmd As SqliteCommand, ByVal rd As SqliteDataReader)
+        Friend Sub New(ByVal cmd As SqliteCommand, ByVal rd As SqliteDataReader, ByVal cn As OleDbConnection)
             m_cmd = cmd
             m_rd = rd
+            m_cn = cn
         End Sub
 
         Public Function Read() As Boolean
@@ -217,6 +224,7 @@ Namespace System.Data.OleDb
         Public Sub Close()
             m_rd.Close()
             m_cmd.Dispose()
+            If m_cn.OpenReader Is Me Then m_cn.OpenReader = Nothing
         End Sub
     End Class
 
@@ -247,7 +255,7 @@ Namespace System.Data.OleDb
 
     ''' <summary>
     ''' Rewrites Jet SQL for SQLite in one pass that copies '...' literals and [names] unchanged:
-    ''' "text" becomes 'text', #date# (written in the current culture) becomes 'yyyy-MM-dd HH:mm:ss',
+    ''' "text" becomes 'text', #date# (month first, as Jet reads it) becomes 'yyyy-MM-dd HH:mm:ss',
     ''' true/false become -1/0, + (text join, Null if a part is Null) becomes ||, Left( becomes
     ''' JetLeft(, each ? becomes @p1, @p2, ... and ; is dropped.
     ''' </summary>
@@ -269,7 +277,7 @@ Namespace System.Data.OleDb
                         i = j
                     Case "#"c
                         j = sql.IndexOf("#"c, i + 1)
-                        Dim d As DateTime = DateTime.Parse(sql.Substring(i + 1, j - i - 1), CultureInfo.CurrentCulture)
+                        Dim d As DateTime = DateTime.Parse(sql.Substring(i + 1, j - i - 1), CultureInfo.InvariantCulture)
                         sb.Append("'").Append(d.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)).Append("'")
                         i = j
                     Case "?"c

@@ -179,7 +179,7 @@ Public Class functions
             Return location
 
         Catch
-
+            m_sqlconn.close()
             Return ""
 
         End Try
@@ -218,6 +218,7 @@ Public Class functions
 
             Return applicant
         Catch
+            m_dataconnection.close()
             Return ""
 
         End Try
@@ -260,8 +261,8 @@ Public Class functions
 
     ''' <summary>
     ''' Returns an open reader on m_objConnection, replacing whatever connection that field held
-    ''' before. The caller owns both; closing the reader does not close the connection, as no
-    ''' CloseConnection behaviour is requested.
+    ''' before. The caller must close the reader; as CloseConnection behaviour is requested, that
+    ''' also closes the connection.
     ''' </summary>
     Private Function GetAllArchiveRecords(ByRef r_serialnumber As String, ByRef r_connstring As String) As OleDbDataReader
         Dim strsql As String
@@ -271,7 +272,7 @@ Public Class functions
         cmd.CommandType = CommandType.Text
         cmd.Parameters.AddWithValue("?", If(r_serialnumber, ""))
         m_objConnection.Open()
-        Dim reader As OleDbDataReader = cmd.ExecuteReader
+        Dim reader As OleDbDataReader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Return reader
     End Function
 
@@ -319,12 +320,14 @@ Public Class functions
     ''' </summary>
     Private Function ApplicationSubmission(ByRef r_objdatareader As OleDbDataReader, ByRef r_connstring As String, ByRef r_strUID As String) As Boolean
         Dim l_template As String
+        Dim l_objconnection1 As New OleDbConnection
+        Dim l_archiveObjDataReader As OleDbDataReader = Nothing
+        Dim l_envelopeconnection As New OleDbConnection
         Try
 
             Dim bSomethingReadFromArchive As Boolean = False
             Dim objSMTPMail As Object = New Resolution.Common.SMTPEMail(ConfigurationSettings.AppSettings("Capture.EmailErrorLocation"), "Capture", ConfigurationSettings.AppSettings("Capture.CABARCDirectory"))
             'variables for Reading from Resolutions Archive
-            Dim l_objconnection1 As New OleDbConnection
             Dim l_serialnumber As String = CStr(r_objdatareader.Item("serialnumber"))
 
 
@@ -335,7 +338,7 @@ Public Class functions
             l_objconnection1.Open()
 
             'Retrieve all other linked archive records
-            Dim l_archiveObjDataReader As OleDbDataReader = GetAllArchiveRecords(l_serialnumber, r_connstring)
+            l_archiveObjDataReader = GetAllArchiveRecords(l_serialnumber, r_connstring)
             ' Every row of the serial number is compared with the master template ID derived from
             ' this row's templateid, not with that templateid itself.
             Dim l_masterTemplateID As Object = m_CaptureCommon.GetmasterTemplateID(r_objdatareader.Item("templateid"))
@@ -368,14 +371,13 @@ Public Class functions
                 ' Only rows whose templateid equals the master template ID feed the form data; the
                 ' other rows of the serial number are drawings and are handled after the XML is
                 ' built.
-                If (l_archiveObjDataReader.Item("templateid") = l_masterTemplateID) Then
+                If Not IsDBNull(l_archiveObjDataReader.Item("templateid")) AndAlso (l_archiveObjDataReader.Item("templateid") = l_masterTemplateID) Then
                     l_template = GetApplicationType(l_archiveObjDataReader)
 
                     If Not (IsDBNull(l_archiveObjDataReader.Item("templateid"))) Then
-                        ' Each matching row overwrites the flag, so only the result for the last
-                        ' row with the master template ID decides whether a package is built.
-                        ' l_template is likewise taken from that last row.
-                        bSomethingReadFromArchive = m_CaptureCommon.PopulateGenericItems(m_objResolutionXMLDoc, l_archiveObjDataReader)
+                        ' A package is built when any row with the master template ID yields
+                        ' data; l_template is taken from the last such row.
+                        bSomethingReadFromArchive = bSomethingReadFromArchive Or m_CaptureCommon.PopulateGenericItems(m_objResolutionXMLDoc, l_archiveObjDataReader)
                     End If
                 End If
             End While
@@ -479,7 +481,6 @@ Public Class functions
                 ' form pages and drawings alike, then the generated CAB, then Planning.XML.
                 Dim l_CABDetails As New ArrayList()
                 Dim l_CABquery As String = "select * from archive where [serialnumber] = ? "
-                Dim l_envelopeconnection As New OleDbConnection
                 l_envelopeconnection.ConnectionString = r_connstring
                 l_envelopeconnection.Open()
                 Dim l_CABadapter As New OleDbCommand(l_CABquery, l_envelopeconnection)
@@ -500,10 +501,10 @@ Public Class functions
 
                 l_smtpserver = System.Configuration.ConfigurationSettings.AppSettings("Capture.smtpserver")         'SMTP Server Name
                 l_fromAddress = System.Configuration.ConfigurationSettings.AppSettings("Capture.FromEmail")         'Email address to send from
-                l_TobeSentTo = System.Configuration.ConfigurationSettings.AppSettings("Capture.sendToEmail")         'Email address to send to
+                l_TobeSentTo = m_strToAddress         'Email address of this form type to send to
                 l_fileLocation = System.Configuration.ConfigurationSettings.AppSettings("Capture.FileLocation")
                 ' The subject is the UID in braces, e.g. UID 42 gives "{42}", and the body is
-                ' empty. The recipient is the Capture.sendToEmail setting.
+                ' empty. The recipient is the form's SendToEmailAddress looked up above.
                 m_CaptureCommon.send(l_TobeSentTo, l_fromAddress, "{" + r_strUID.ToString + "}", "", l_smtpserver, l_CABDetails)
 
 
@@ -513,6 +514,10 @@ Public Class functions
         Catch
             ResolutionError.detailedError(Err.Description, "Template Match function", False)
             Return False
+        Finally
+            If Not l_archiveObjDataReader Is Nothing Then l_archiveObjDataReader.Close()
+            l_objconnection1.Close()
+            l_envelopeconnection.Close()
         End Try
 
     End Function

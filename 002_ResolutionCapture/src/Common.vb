@@ -40,11 +40,12 @@ Public Class Common
     ''' Returns False after logging any error.
     ''' </summary>
     Public Function PopulateGenericItems(ByRef m_objResolutionXMLDoc As System.Xml.XmlDocument, ByRef r_objDataReader As System.Data.OleDb.OleDbDataReader) As Boolean
+        Dim dbconn As System.Data.OleDb.OleDbConnection
+        Dim dblistdatareader As System.Data.OleDb.OleDbDataReader
         Try
-            Dim dbconn As System.Data.OleDb.OleDbConnection = MakeMetaDataConnection()
+            dbconn = MakeMetaDataConnection()
             Dim l_strsql As String
             Dim dbcmd As System.Data.OleDb.OleDbCommand
-            Dim dblistdatareader As System.Data.OleDb.OleDbDataReader
 
 
             l_strsql = "SELECT Fields.*, AppFormPages.TemplateID " & _
@@ -85,6 +86,8 @@ Public Class Common
             PopulateGenericItems = True
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Error in PopulateGenericItems", False)
+            If Not dblistdatareader Is Nothing Then dblistdatareader.Close()
+            If Not dbconn Is Nothing Then dbconn.Close()
             PopulateGenericItems = False
         End Try
 
@@ -92,9 +95,9 @@ Public Class Common
     End Function
 
     ''' <summary>
-    ''' Shadows the base send. Returns Err for an empty To or From or when no base message is
-    ''' created, returns the AddAttachments result when that is not OK, and returns OK once the
-    ''' message is sent.
+    ''' Shadows the base send. Returns Err for an empty To or From, when no base message is
+    ''' created or when the send fails, returns the AddAttachments result when that is not OK, and
+    ''' returns OK once the message is sent.
     ''' </summary>
     Public Shadows Function send(ByVal v_strTo As String, ByVal v_strFrom As String, ByVal v_strSubject As String, ByVal v_strEMailBody As String, ByVal v_strSMTPServer As String, ByVal v_objAttachments As ArrayList) As Resolution.Common.SMTPEMail.ClassResult
         Try
@@ -159,6 +162,7 @@ Public Class Common
                     ex = ex.InnerException
 
                 Loop
+                Return ClassResult.Err
             End Try
         Catch ex As Exception
             ' The full exception text is kept in ErrorMessage for the caller.
@@ -343,10 +347,11 @@ Public Class Common
     ''' </summary>
     Public Shared Function PopulateFileAttachmentLeaves(ByRef r_ConnString As String, ByRef r_objDataReader As System.Data.OleDb.OleDbDataReader, ByVal v_objXMLdocument As System.Xml.XmlDocument, ByRef r_XMLFilename As String, ByVal v_apptype As String) As Boolean
 
+        Dim l_dbconn As New System.Data.OleDb.OleDbConnection
+        Dim l_dbUpdateconn As New System.Data.OleDb.OleDbConnection
         Try
 
 
-            Dim l_dbconn As New System.Data.OleDb.OleDbConnection
             Dim l_dbcmd As System.Data.OleDb.OleDbCommand
             Dim l_dbdatareader As System.Data.OleDb.OleDbDataReader
             Dim l_blnresult As Boolean
@@ -355,7 +360,6 @@ Public Class Common
             l_dbconn.Open()
             ' A second connection is used for the updates because an OleDb connection cannot run
             ' another command while the data reader on l_dbconn is still open.
-            Dim l_dbUpdateconn As New System.Data.OleDb.OleDbConnection
             l_dbUpdateconn.ConnectionString = r_ConnString
             Dim l_strsql As String
             Dim l_strSerial As String
@@ -454,7 +458,7 @@ Public Class Common
                     l_dbUpdateconn.Close()
                     l_objcommon = New Common
 
-                    l_objcommon.addfileAttachmentLeavesPP(v_objXMLdocument, l_strSerial, l_strfiledescription, l_dbdatareader("cabfilename").ToString, v_apptype)
+                    l_objcommon.addfileAttachmentLeavesPP(v_objXMLdocument, l_strSerial, l_strfiledescription, l_strCabfilename, v_apptype)
 
                 End If
 
@@ -472,6 +476,11 @@ Public Class Common
             MsgBox(ex.Message)
             MsgBox(ex.Source)
             PopulateFileAttachmentLeaves = False
+        Finally
+            ' Closing a connection also closes its open reader and rolls back an uncommitted
+            ' transaction, so early exits and errors leave nothing open.
+            l_dbconn.Close()
+            l_dbUpdateconn.Close()
         End Try
     End Function
 
@@ -667,6 +676,7 @@ Public Class Common
                 ' loop.
                 Common.addDetailsPlanning(XMLDoc, dblistdatareader("ScanImageFieldName"), r_objDataReader, dblistdatareader("XMLelementName"), dblistdatareader("XMLParentage"))
             End While
+            dblistdatareader.Close()
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Populating Wrapper Fields", False)
         End Try
@@ -724,8 +734,9 @@ Public Class Common
     ''' column 0 raises, and the error is logged and Nothing returned.
     ''' </summary>
     Public Function GetApplicationFormInfo(ByRef r_templateID As String, ByRef r_fieldname As String) As String
+        Dim l_dbconn As System.Data.OleDb.OleDbConnection
         Try
-            Dim l_dbconn As System.Data.OleDb.OleDbConnection = MakeMetaDataConnection()
+            l_dbconn = MakeMetaDataConnection()
             Dim l_strsql As String
             Dim l_dbcmd As System.Data.OleDb.OleDbCommand
             Dim l_dbdatareader As System.Data.OleDb.OleDbDataReader
@@ -745,6 +756,7 @@ Public Class Common
 
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Getting application form information", False)
+            If Not l_dbconn Is Nothing Then l_dbconn.Close()
         End Try
     End Function
     ''' <summary>
@@ -752,8 +764,9 @@ Public Class Common
     ''' no such row exists, the fixed ID below is returned.
     ''' </summary>
     Public Function GetmasterTemplateID(ByRef r_templateID As Object) As String
+        Dim l_dbconn As System.Data.OleDb.OleDbConnection
         Try
-            Dim l_dbconn As System.Data.OleDb.OleDbConnection = MakeMetaDataConnection()
+            l_dbconn = MakeMetaDataConnection()
             Dim l_strsql As String
             Dim l_dbcmd As System.Data.OleDb.OleDbCommand
             Dim l_dbdatareader As System.Data.OleDb.OleDbDataReader
@@ -774,6 +787,9 @@ Public Class Common
 
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Getting master Template ID", False)
+        Finally
+            ' Closing the connection also closes the reader.
+            If Not l_dbconn Is Nothing Then l_dbconn.Close()
         End Try
 
     End Function
@@ -822,7 +838,8 @@ Public Class Common
                                         l_blncheck = False
                                     End If
                                     If l_blncheck = True Then
-                                        l_strsql = "update archive set " & l_strFieldname & " = '" & l_serialDataReader(intident) & "' where recordid = " & l_datareader("recordid")
+                                        l_strsql = "update archive set " & l_strFieldname & " = ? where recordid = ?"
+                                        getArchiveDataSet(l_strsql, m_strconnection, l_serialDataReader(intident), l_datareader("recordid")).Close()
                                     End If
 
                                 End If
@@ -903,7 +920,7 @@ Public Class Common
     End Function
     ''' <summary>
     ''' Opens a new connection for every call and returns the open reader, so the caller owns
-    ''' closing it.
+    ''' closing it. Closing the reader also closes that connection.
     ''' </summary>
     Private Function getArchiveDataSet(ByRef r_strsql As String, ByRef r_connstring As String, ByVal ParamArray v_params() As Object) As System.Data.OleDb.OleDbDataReader
         Try
@@ -917,7 +934,7 @@ Public Class Common
             For l_index = 0 To v_params.Length - 1
                 dbcmd.Parameters.Add(New System.Data.OleDb.OleDbParameter("@p" & l_index, v_params(l_index)))
             Next
-            Dim dblistdatareader As System.Data.OleDb.OleDbDataReader = dbcmd.ExecuteReader
+            Dim dblistdatareader As System.Data.OleDb.OleDbDataReader = dbcmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dblistdatareader
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Carrying out SQL action against archive database", False)
@@ -939,7 +956,8 @@ Public Class Common
             " FROM (AppFormPages INNER JOIN Fields ON AppFormPages.ID_AppFormPage = Fields.ID_AppFormPage) INNER JOIN XMLdocFields ON Fields.ID_XMLDocField = XMLdocFields.ID_XMLDocField " & _
             "WHERE (((AppFormPages.ID_AppForm)=" & CType(v_appformID, String) & "));"
 
-            Return getMetaDataSet(l_strsql, l_dbconn)
+            ' Closing the returned reader also closes l_dbconn.
+            Return New System.Data.OleDb.OleDbCommand(l_strsql, l_dbconn).ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Getting Wrapper Questions", False)
         End Try

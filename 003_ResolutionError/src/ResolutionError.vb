@@ -33,6 +33,7 @@ Public Class ResolutionError
             l_frmerror.LblDetailedErrorMsg.Text = Msg
             ' Blocks until the user responds, so the log is written after the dialog closes.
             l_frmerror.ShowDialog()
+            l_frmerror.Dispose()
         End If
         l_logfilelocation = AppSettings.Item("ErrorFileLocation")
         ' In VB a missing key (Nothing) also equals "", so it too gets the default.

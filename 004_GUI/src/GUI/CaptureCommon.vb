@@ -82,6 +82,7 @@ Public Class CaptureCommon
             l_objMetaDataConnection.Close()
             Return True
         Catch ex As Exception
+            If l_objMetaDataConnection IsNot Nothing Then l_objMetaDataConnection.Close()
             ResolutionError.detailedError(ex.Message, "Error in PopulateGenericItems", False)
             Return False
         End Try
@@ -306,6 +307,9 @@ Public Class CaptureCommon
             m_objCheckConnection.Close()
             Return True
         Catch ex As Exception
+            ' Closing the connections also closes the reader and rolls back an open transaction.
+            If m_objCheckConnection IsNot Nothing Then m_objCheckConnection.Close()
+            If m_objCheckConnection2 IsNot Nothing Then m_objCheckConnection2.Close()
             MsgBox(ex.Message)
             MsgBox(ex.Source)
             Return False
@@ -358,7 +362,7 @@ Public Class CaptureCommon
         Dim m_intcnt As Integer
         Try
             l_nodevalue = r_node.ChildNodes
-            For m_intcnt = 0 To l_nodevalue.Count
+            For m_intcnt = 0 To l_nodevalue.Count - 1
                 If UCase(l_nodevalue.Item(m_intcnt).Name) = UCase(v_nodename) Then
                     l_node = l_nodevalue.Item(m_intcnt)
                     l_node.InnerText = v_nodevalue
@@ -467,6 +471,8 @@ Public Class CaptureCommon
             End While
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Populating Wrapper Fields", False)
+        Finally
+            If l_objReader IsNot Nothing Then l_objReader.Close()
         End Try
     End Sub
 
@@ -532,6 +538,7 @@ Public Class CaptureCommon
             l_dbconn.Close()
             Return l_strincremented
         Catch ex As Exception
+            If l_dbconn IsNot Nothing Then l_dbconn.Close()
             ResolutionError.detailedError(ex.Message, "Getting application form information", False)
             Return ""
         End Try
@@ -543,8 +550,9 @@ Public Class CaptureCommon
     ''' </summary>
     Public Function GetmasterTemplateID(ByRef r_templateID As Integer) As String
         Dim l_strtemplate As String
+        Dim l_dbconn As OleDbConnection
         Try
-            Dim l_dbconn As OleDbConnection = MakeMetaDataConnection()
+            l_dbconn = MakeMetaDataConnection()
             Dim l_objCommand As OleDbCommand
             Dim l_objDataReader As OleDbDataReader
 
@@ -563,6 +571,9 @@ Public Class CaptureCommon
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Getting master Template ID", False)
             Return Nothing
+        Finally
+            ' Closing the connection also closes its reader.
+            If l_dbconn IsNot Nothing Then l_dbconn.Close()
         End Try
     End Function
 
@@ -581,6 +592,7 @@ Public Class CaptureCommon
         Dim m_objtargetReadingRS As OleDbDataReader
         Dim m_blnupdateField As Boolean
         Dim m_strfieldname As String
+        Dim m_objUpdateConnection As OleDbConnection
 
         Try
             For l_intTemplateLoop = 0 To m_strTemplateidarray.Length - 1
@@ -609,11 +621,18 @@ Public Class CaptureCommon
                                 ' considered. NULLs, and NUM fields holding 0, count as empty.
                                 If Not IsDBNull(m_objtargetReadingRS(m_intFieldcount)) Then  'skip NULL fields
                                     m_blnupdateField = True
-                                    If UCase(Left(m_strfieldname, 3)) = "NUM" And m_objtargetReadingRS(m_intFieldcount) = 0 Then
+                                    If UCase(Left(m_strfieldname, 3)) = "NUM" AndAlso m_objtargetReadingRS(m_intFieldcount) = 0 Then
                                         m_blnupdateField = False
                                     End If
                                     If m_blnupdateField = True Then
-                                        m_strArchiveSQL = "update archive set " & m_strfieldname & " = '" & m_objtargetReadingRS(m_intFieldcount) & "' where recordid = " & m_objArchiveRS("recordid")
+                                        m_strArchiveSQL = "update archive set " & m_strfieldname & " = ? where recordid = ?"
+                                        ' The readers hold their own connections, so the update runs on a new one.
+                                        m_objUpdateConnection = MakeArchiveDataConnection(m_strconnection)
+                                        Dim l_objUpdateCommand As New OleDbCommand(m_strArchiveSQL, m_objUpdateConnection)
+                                        l_objUpdateCommand.Parameters.AddWithValue("?", m_objtargetReadingRS(m_intFieldcount))
+                                        l_objUpdateCommand.Parameters.AddWithValue("?", m_objArchiveRS("recordid"))
+                                        l_objUpdateCommand.ExecuteNonQuery()
+                                        m_objUpdateConnection.Close()
                                     End If
                                 End If
                             End If
@@ -625,6 +644,7 @@ Public Class CaptureCommon
                 m_objArchiveRS.Close()
             Next
         Catch ex As Exception
+            If m_objUpdateConnection IsNot Nothing Then m_objUpdateConnection.Close()
             ResolutionError.detailedError(ex.Message, "consolidating fields", False)
         End Try
     End Sub
@@ -669,13 +689,13 @@ Public Class CaptureCommon
     ''' The reader is returned open and still uses r_dbconn, which cannot run another command until
     ''' the caller closes the reader. Returns Nothing on error.
     ''' </summary>
-    Private Function getMetaDataSet(ByRef r_strsql As String, ByRef r_dbconn As OleDbConnection) As OleDbDataReader
+    Private Function getMetaDataSet(ByRef r_strsql As String, ByRef r_dbconn As OleDbConnection, Optional ByVal v_behaviour As CommandBehavior = CommandBehavior.Default) As OleDbDataReader
         'This function is used to return a specific dataset for review.
     
         Try
             Dim l_objCommand As OleDbCommand = New OleDbCommand(r_strsql, r_dbconn)
             l_objCommand.CommandType = CommandType.Text
-            Dim l_objDataReader As OleDbDataReader = l_objCommand.ExecuteReader
+            Dim l_objDataReader As OleDbDataReader = l_objCommand.ExecuteReader(v_behaviour)
             Return l_objDataReader
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Carrying out SQL action against metadata", False)
@@ -684,8 +704,8 @@ Public Class CaptureCommon
     End Function
 
     ''' <summary>
-    ''' Opens a new connection on every call. If the connection fails, the command throws, the error
-    ''' is logged and Nothing is returned.
+    ''' Opens a new connection on every call; closing the returned reader closes it. If the connection
+    ''' fails, the command throws, the error is logged and Nothing is returned.
     ''' </summary>
     Private Function getArchiveDataSet(ByRef r_strsql As String, ByRef r_connstring As String) As OleDbDataReader
         'This function is used to return a specific dataset for review against a given connection string.
@@ -693,7 +713,7 @@ Public Class CaptureCommon
             Dim l_dbconn As OleDbConnection = MakeArchiveDataConnection(r_connstring)
             Dim l_objCommand As OleDbCommand = New OleDbCommand(r_strsql, l_dbconn)
             l_objCommand.CommandType = CommandType.Text
-            Dim l_objDataReader As OleDbDataReader = l_objCommand.ExecuteReader
+            Dim l_objDataReader As OleDbDataReader = l_objCommand.ExecuteReader(CommandBehavior.CloseConnection)
             Return l_objDataReader
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Carrying out SQL action against archive database", False)
@@ -704,7 +724,8 @@ Public Class CaptureCommon
     ''' <summary>
     ''' Wrapper mappings take element name and parentage from XMLdocFields via ID_XMLDocField,
     ''' whereas PopulateGenericItems reads them from Fields. v_appformID is an Integer, so it enters
-    ''' the SQL as plain digits. The metadata connection stays open for the reader's lifetime.
+    ''' the SQL as plain digits. The metadata connection stays open for the reader's lifetime and
+    ''' closes with it.
     ''' </summary>
     Private Function GetWrapperQuestions(ByVal v_appformID As Integer) As OleDbDataReader
         Try
@@ -713,7 +734,7 @@ Public Class CaptureCommon
             'For each application type, we'll loop through the xmlDocsFields table, applying the specific values
             Dim l_dbconn As OleDbConnection = MakeMetaDataConnection()
             Dim l_strSQL As String = "SELECT Fields.ScanImageFieldName, AppFormPages.ID_AppForm, Fields.QuestionText, XMLdocFields.XMLElementName, XMLdocFields.XMLParentage  FROM (AppFormPages INNER JOIN Fields ON AppFormPages.ID_AppFormPage = Fields.ID_AppFormPage) INNER JOIN XMLdocFields ON Fields.ID_XMLDocField = XMLdocFields.ID_XMLDocField WHERE (((AppFormPages.ID_AppForm)=" & v_appformID & "));"
-            Return getMetaDataSet(l_strSQL, l_dbconn)
+            Return getMetaDataSet(l_strSQL, l_dbconn, CommandBehavior.CloseConnection)
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message(), "Getting Wrapper Questions", False)
             Return Nothing

@@ -30,9 +30,9 @@ Public Class Common
 
     Public Function PopulateGenericItems(ByRef m_objResolutionXMLDoc As XmlDocument, ByRef r_objDataReader As OleDbDataReader) As Boolean
 
-
+        Dim objMetaDataConn As OleDbConnection
         Try
-            Dim objMetaDataConn As OleDbConnection = MakeMetaDataConnection()
+            objMetaDataConn = MakeMetaDataConnection()
             Dim m_strSQLQuery As String
             Dim objMetaDataCommand As OleDbCommand
             Dim objMetaDataReader As OleDbDataReader
@@ -89,6 +89,7 @@ Public Class Common
         Catch ex As Exception
             ' On any error False is returned, and elements already filled keep their values.
             Tracer.Trace("Error in PopulateGenericItems" & ex.Message, True)
+            If Not objMetaDataConn Is Nothing Then objMetaDataConn.Close()
             Return False
         End Try
 
@@ -307,17 +308,17 @@ Public Class Common
 
 
 
+        Dim objConn As OleDbConnection = New OleDbConnection
+        ' A second connection is needed because objConn stays busy while its reader is open.
+        ' This one is opened and closed around each row's update.
+        Dim objConnectionForUpdates As OleDbConnection = New OleDbConnection
         Try
             'this function makes the file attachment leaves within the xml document
             'and selects the actual images from the archive and stores them in the archive database (path)
 
-            Dim objConn As OleDbConnection = New OleDbConnection
             objConn.ConnectionString = r_ConnString
             objConn.Open()
 
-            ' A second connection is needed because objConn stays busy while its reader is open.
-            ' This one is opened and closed around each row's update.
-            Dim objConnectionForUpdates As OleDbConnection = New OleDbConnection
             objConnectionForUpdates.ConnectionString = r_ConnString
 
             Dim m_strSQLstmt, m_strDSPcabfilepath, m_strFilename, m_UID, m_strCheckFileName, m_elementname, m_parentName As String
@@ -422,6 +423,9 @@ Public Class Common
             ' box is dismissed.
             MsgBox(ex.Message)
             MsgBox(ex.Source)
+            ' Closing the connections also closes the reader and rolls back an open transaction.
+            objConn.Close()
+            objConnectionForUpdates.Close()
             Return False
         End Try
 
@@ -491,7 +495,7 @@ Public Class Common
             Dim nodelist As XmlNodeList = r_node.ChildNodes
             ' Matching is case-insensitive, covers direct children only, and sets only the first
             ' match. A name with no match leaves the node unchanged, and any error is swallowed.
-            For m_intcnt = 0 To nodelist.Count
+            For m_intcnt = 0 To nodelist.Count - 1
                 If UCase(nodelist.Item(m_intcnt).Name) = UCase(v_nodename) Then
                     Dim tmpNode As XmlNode = nodelist.Item(m_intcnt)
                     tmpNode.InnerText = v_nodevalue
@@ -644,6 +648,7 @@ Public Class Common
                 addDetailsPlanning(XMLDoc, m_objMetaDataReader.Item("ScanImageFieldName"), r_objDataReader, m_objMetaDataReader.Item("XMLelementName"), m_objMetaDataReader.Item("XMLParentage"))
 
             End While
+            m_objMetaDataReader.Close()
 
         Catch ex As Exception
             Tracer.Trace(ex.Message, True, "Populating Wrapper Fields")
@@ -724,6 +729,7 @@ Public Class Common
             Return m_returnvalue
         Catch ex As Exception
             Tracer.Trace("Getting application form information. " & ex.Message, True)
+            If Not m_objMetaDataConn Is Nothing Then m_objMetaDataConn.Close()
             Return ""
         End Try
 
@@ -762,6 +768,9 @@ Public Class Common
         Catch ex As Exception
             Tracer.Trace("Getting master Template ID. " & ex.Message, True)
             Return ""
+        Finally
+            ' Closing the connection also closes the reader.
+            If Not m_objMetaDataConn Is Nothing Then m_objMetaDataConn.Close()
         End Try
 
 
@@ -826,8 +835,9 @@ Public Class Common
                                     End If
 
                                     If v_canupdate = True Then
-                                        m_strsql = "update archive set " & l_fldname & " = '" & v_archiverecord.Item(j) & "' " & _
-                                        "" & "where recordid = " & m_allrecords("recordid")
+                                        m_strsql = "update archive set " & l_fldname & " = ? " & _
+                                        "" & "where recordid = ?"
+                                        getArchiveDataSet(m_strsql, m_strconnection, v_archiverecord.Item(j), m_allrecords("recordid")).Close()
                                     End If
                                 End If
                             End If
@@ -923,9 +933,9 @@ Public Class Common
             For Each v_value As Object In v_values
                 m_objCommand.Parameters.AddWithValue("?", If(v_value, CObj("")))
             Next
-            ' Each call opens its own connection for the returned reader. Nothing is returned if
-            ' opening or executing fails.
-            getArchiveDataSet = m_objCommand.ExecuteReader()
+            ' Each call opens its own connection for the returned reader, and closing the reader
+            ' closes it. Nothing is returned if opening or executing fails.
+            getArchiveDataSet = m_objCommand.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
             Tracer.Trace("Carrying out SQL action against archive database." & ex.Message, True)
             Return Nothing
@@ -945,9 +955,10 @@ Public Class Common
                 " FROM (AppFormPages INNER JOIN Fields ON AppFormPages.ID_AppFormPage = Fields.ID_AppFormPage) INNER JOIN XMLdocFields ON Fields.ID_XMLDocField = XMLdocFields.ID_XMLDocField" & _
                 " WHERE (((AppFormPages.ID_AppForm)=" & v_appformID & "));"
 
-            ' The connection opened here stays with the returned reader. v_appformID is an
-            ' Integer, so concatenating it cannot bring quotes into the SQL.
-            GetWrapperQuestions = getMetaDataSet(m_strSQLstring, r_objMetaDataconn)
+            ' The connection opened here stays with the returned reader, and closing the reader
+            ' closes it. v_appformID is an Integer, so concatenating it cannot bring quotes into
+            ' the SQL.
+            GetWrapperQuestions = New OleDbCommand(m_strSQLstring, r_objMetaDataconn).ExecuteReader(CommandBehavior.CloseConnection)
 
         Catch ex As Exception
             Tracer.Trace("Getting Wrapper Questions. " & ex.Message, True)
@@ -1022,6 +1033,7 @@ Public Class Common
             End If
 
         Catch ex As Exception
+            Tracer.Trace("Getting field name for " & v_XMLElementname & ". " & ex.Message, True)
             Return "fld1"
         Finally
         End Try

@@ -97,7 +97,7 @@ Friend Class Encrypt
             Dim intBytes As Integer = CInt((KeySize / 8) - 1D)
             Return StringToBytes(PrivateKey, intBytes)
         Catch ex As Exception
-            Return Nothing
+            Throw
         End Try
     End Function
 
@@ -106,7 +106,7 @@ Friend Class Encrypt
             Dim intBytes As Integer = CInt((BlockSize / 8) - 1D)
             Return StringToBytes(InitialisationVector, intBytes)
         Catch ex As Exception
-            Return Nothing
+            Throw
         End Try
     End Function
 
@@ -126,7 +126,7 @@ Friend Class Encrypt
             Next intCount
             Return arrBytes
         Catch ex As Exception
-            Return Nothing
+            Throw
         End Try
     End Function
 

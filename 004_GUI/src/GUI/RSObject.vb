@@ -94,6 +94,9 @@ Public Class RSObject
             If m_objErrorLog Is Nothing Then Return False
             With Me
 
+                ' The file is read again, so entries that another object wrote to it are kept.
+                m_objErrorLog = .GetErrorLog(.ApplicationName)
+
                 ' Long date and time strings follow the current culture, so the stored text
                 ' differs between machines.
                 l_objErrorNode = .GetErrorNode(m_objErrorLog.DocumentElement, v_strErrorMessage, System.DateTime.Now.ToLongDateString(), System.DateTime.Now.ToLongTimeString())

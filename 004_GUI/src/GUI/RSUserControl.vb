@@ -32,9 +32,9 @@ Public Class RSUserControl
             ' root element come from Application.ProductName, and the folder is the executable's
             ' folder.
             m_objRSObject = New RSObject(ErrorLogName, ErrorLogDirectory, ApplicationName)
-            ' Runs after RSObject's own Initialise, so this status replaces the one Initialise
-            ' set.
-            Status = ClassStatus.STATUS_VALID
+            ' Runs after RSObject's own Initialise, so valid is set only when Initialise left the
+            ' log valid.
+            If m_objRSObject.Status = RSObject.ClassStatus.STATUS_VALID Then Status = ClassStatus.STATUS_VALID
         Catch ex As Exception
             Status = ClassStatus.STATUS_INVALID
         End Try

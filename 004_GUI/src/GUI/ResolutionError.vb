@@ -22,6 +22,7 @@ Public Class ResolutionError
             Disp.LblWhereErrorOccured.Text = where
             Disp.LblDetailedErrorMsg.Text = Msg
             Disp.ShowDialog()
+            Disp.Dispose()
         End If
 
         Dim ResError As RSObject

@@ -91,7 +91,7 @@ Public Class Tracer
                 Dim trace As StackTrace = New StackTrace(True)
 
                 ' Without symbol files the line number reads 0.
-                Dim frame As StackFrame = trace.GetFrame(2) ' 0 is here, 1 is parent, ...
+                Dim frame As StackFrame = trace.GetFrame(1) ' 0 is here, 1 is parent, ...
                 traceMessage = Now.ToString("HH:mm:ss") & " : Method Name: " & frame.GetMethod().Name & ", Line Number: " & frame.GetFileLineNumber() & ". " & indentSpace & msg
             Else
                 traceMessage = Now.ToString("HH:mm:ss") & " : ~ " & indentSpace & msg

@@ -56,13 +56,12 @@ Public Class functions
             objsasconnection.ConnectionString = v_ConnectionString
             objsasconnection.Open()
 
-            ' The timestamp is embedded as an Access #date# literal built from Now.ToString, so
-            ' its format follows the current culture. Only the serial number is passed as a
-            ' parameter.
-            strSQLCmd = "update archive set SAS_Status = 1, SAS_ToProcess = #" & Now.ToString & "# where [serialnumber] = ?"
+            ' The timestamp and the serial number are passed as parameters, in that order.
+            strSQLCmd = "update archive set SAS_Status = 1, SAS_ToProcess = ? where [serialnumber] = ?"
             objcomm = New OleDb.OleDbCommand(strSQLCmd)
             objcomm.Connection = objsasconnection
             objcomm.CommandType = CommandType.Text
+            objcomm.Parameters.AddWithValue("@sastoprocess", Now)
             objcomm.Parameters.AddWithValue("@serialnumber", v_struid.ToString)
             ' Zero affected rows, meaning no record with this serial number, shows a message box.
             ' Exceptions are only traced and are not rethrown.
@@ -72,6 +71,8 @@ Public Class functions
 
         Catch ex As Exception
             Tracer.Trace("Error in Updating SAS." & ex.Message, True, "UpdateForSAS")
+        Finally
+            objsasconnection.Close()
         End Try
     End Sub
 
@@ -139,6 +140,7 @@ Public Class functions
             Conn.Close()
             Return strDescription
         Catch
+            If Not Conn Is Nothing Then Conn.Close()
             Return "Error retrieving"
         End Try
     End Function
@@ -198,6 +200,7 @@ Public Class functions
             objconn.dispose()
             Return StrLocation
         Catch
+            objconn.close()
             Return ""
         End Try
 
@@ -227,6 +230,7 @@ Public Class functions
             objconn.close()
             Return applicantName
         Catch
+            objconn.close()
             Return ""
         End Try
     End Function
@@ -264,7 +268,7 @@ Public Class functions
 
     ''' <summary>
     ''' A new connection replaces m_objConnection and is left open, because the returned reader
-    ''' needs it.
+    ''' needs it; closing the reader closes it.
     ''' </summary>
     Private Function GetAllArchiveRecords(ByRef r_serialnumber As String, ByRef r_connstring As String) As OleDb.OleDbDataReader
         Dim m_appStatsDataReader As OleDb.OleDbDataReader
@@ -274,7 +278,7 @@ Public Class functions
         objcmd.CommandType = CommandType.Text
         objcmd.Parameters.AddWithValue("@serialnumber", r_serialnumber)
         m_objConnection.Open()
-        m_appStatsDataReader = objcmd.ExecuteReader
+        m_appStatsDataReader = objcmd.ExecuteReader(CommandBehavior.CloseConnection)
         Return m_appStatsDataReader
     End Function
 
@@ -303,12 +307,12 @@ Public Class functions
 
 
     Private Function ApplicationSubmission(ByRef r_objdatareader As System.Data.OleDb.OleDbDataReader, ByRef r_connstring As String, ByRef r_strUID As String) As Boolean
+        Dim cnntemp As New OleDb.OleDbConnection
+
+        Dim objtemplateDataReader As System.Data.OleDb.OleDbDataReader = Nothing
         Try
 
             Dim applicationFormFound As Boolean = False
-            Dim cnntemp As New OleDb.OleDbConnection
-
-            Dim objtemplateDataReader As System.Data.OleDb.OleDbDataReader
 
             ' serialnumber groups every archive row of one submission: the form pages and the
             ' supporting files.
@@ -334,14 +338,14 @@ Public Class functions
 
             While objtemplateDataReader.Read()
                 ' Only rows belonging to the master template count as the application form.
-                ' applicationFormFound ends up as the result for the last such row. If no row
+                ' applicationFormFound is True when any such row was populated. If no row
                 ' matches, strNameofForm stays Nothing, but the output branch below is then
                 ' skipped.
-                If objtemplateDataReader.Item("templateid") = templateID Then
+                If Not IsDBNull(objtemplateDataReader.Item("templateid")) AndAlso objtemplateDataReader.Item("templateid") = templateID Then
 
                     strNameofForm = GetApplicationType(objtemplateDataReader)
                     If Not IsDBNull((objtemplateDataReader.Item("templateid"))) Then
-                        applicationFormFound = m_CaptureCommon.PopulateGenericItems(m_objResolutionXMLDoc, objtemplateDataReader)
+                        applicationFormFound = applicationFormFound Or m_CaptureCommon.PopulateGenericItems(m_objResolutionXMLDoc, objtemplateDataReader)
                     End If
                 End If
             End While
@@ -350,7 +354,7 @@ Public Class functions
             m_CaptureCommon.PopulateNonTemplateInformation(m_objResolutionXMLDoc, struid)
 
             ' If no form row matched, or the generic items could not be populated, no files are
-            ' written and no rows are inserted, but the function still returns True.
+            ' written, no rows are inserted and the function returns False.
             If applicationFormFound Then
 
                 ' These settings hold archive column names. They are used both to read drawing
@@ -466,9 +470,8 @@ Public Class functions
                 strMyCommand = strMyCommand & revisionnumberField & ","
                 strMyCommand = strMyCommand & shetnumberField
                 strMyCommand = strMyCommand & ") values ("
-                ' The created date is written as an Access date literal in the current culture's
-                ' general date format.
-                strMyCommand = strMyCommand & "#" & FormatDateTime(Now, DateFormat.GeneralDate) & "#,"
+                ' The created date is the first parameter.
+                strMyCommand = strMyCommand & "?,"
                 strMyCommand = strMyCommand & "?,"
                 strMyCommand = strMyCommand & "?,"
                 strMyCommand = strMyCommand & "?,"
@@ -485,8 +488,9 @@ Public Class functions
                 Dim strobjcommand As New OleDb.OleDbCommand(strMyCommand, cnntemp)
                 strobjcommand.CommandType = CommandType.Text
                 ' OleDb binds ? placeholders by position, not by name, so these must be added in
-                ' the order imagereference, filename, serialnumber. Both path parameters carry the
-                ' same full path of the saved file.
+                ' the order created, imagereference, filename, serialnumber. Both path parameters
+                ' carry the same full path of the saved file.
+                strobjcommand.Parameters.AddWithValue("@created", Now)
                 strobjcommand.Parameters.AddWithValue("@imagereference", strXMLSavelocation)
                 strobjcommand.Parameters.AddWithValue("@filename", strXMLSavelocation)
                 strobjcommand.Parameters.AddWithValue("@serialnumber", r_objdatareader.Item("serialnumber").ToString)
@@ -504,7 +508,7 @@ Public Class functions
                 strMyCommand = strMyCommand & revisionnumberField & ","
                 strMyCommand = strMyCommand & shetnumberField
                 strMyCommand = strMyCommand & ") values ("
-                strMyCommand = strMyCommand & "#" & FormatDateTime(Now, DateFormat.GeneralDate) & "#,"
+                strMyCommand = strMyCommand & "?,"
                 strMyCommand = strMyCommand & "?,"
                 strMyCommand = strMyCommand & "?,"
                 strMyCommand = strMyCommand & "?,"
@@ -520,6 +524,7 @@ Public Class functions
 
                 strobjcommand = New OleDb.OleDbCommand(strMyCommand, cnntemp)
                 strobjcommand.CommandType = CommandType.Text
+                strobjcommand.Parameters.AddWithValue("@created", Now)
                 strobjcommand.Parameters.AddWithValue("@imagereference", strFileName)
                 strobjcommand.Parameters.AddWithValue("@filename", strFileName)
                 strobjcommand.Parameters.AddWithValue("@serialnumber", r_objdatareader.Item("serialnumber").ToString)
@@ -527,13 +532,16 @@ Public Class functions
                 Tracer.Trace("Inserted " & recordsinsert & " record into database (Planning.XML)", True)
             End If
 
-            ' True means no exception occurred. It does not mean that an output file was produced.
-            Return True
+            ' True means the output files were written and the rows inserted.
+            Return applicationFormFound
         Catch ex As Exception
             ' Any exception returns False. Work already done, such as saved files or a first
             ' insert, is not undone.
             Tracer.Trace(ex.Message & ex.StackTrace, True, "Template Match function")
             Return False
+        Finally
+            If Not objtemplateDataReader Is Nothing Then objtemplateDataReader.Close()
+            cnntemp.Close()
         End Try
 
     End Function

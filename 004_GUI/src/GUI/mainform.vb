@@ -107,6 +107,7 @@ Public Class mainform
         Dim v_conn1 As New ADODB.Connection
         If Not File.Exists(r_selectedDB) Then
             ResolutionError.detailedError("Database " & r_selectedDB & " does not exist", "Selecting Database", False)
+            m_isDatabaseCorrect = False
         Else
             ' Ole DB Services=-4 turns off OLE DB session pooling and automatic transaction
             ' enlistment.
@@ -309,7 +310,7 @@ Public Class mainform
         Dim m_ds As New DataSet
         Dim l_fieldContents As String
         Dim p_command As OleDbCommand
-        Dim l_cn As OleDbConnection
+        Dim l_cn As New OleDbConnection(m_strConnection)
 
         Try
             sqlSelect = "select " & r_fieldname & " from archive where templateid = ? and serialnumber = ?"
@@ -333,6 +334,7 @@ Public Class mainform
                     l_cn.Open()
                 End If
                 p_command.ExecuteNonQuery()
+                l_cn.Close()
             End If
         Catch
             ResolutionError.detailedError(Err.Description, "Consolidating data for " + r_fieldname + " on application " + r_Serialnumber, False)
@@ -380,6 +382,9 @@ Public Class mainform
                 If CBool(DataGrid1.Cols(1)(v_NumProcessed + 1)) Then
                     strserail = DataGrid1.Cols(2)(v_NumProcessed + 1)
                     addStatusRow("Processing application: " + strserail)
+                    ' Both are reset for each application, so nothing is left over from the previous one.
+                    updateDb = False
+                    m_objSAPApplication = Nothing
 
 
                     v_uid = "select * from archive where [serialnumber] = ? and templateid <> 'unknown' "
@@ -402,10 +407,8 @@ Public Class mainform
 
                                 Dim f As New functions
 
-                                ' updateDb is a field. If no row for this serial passes the
-                                ' template check, it keeps the value left by the previous
-                                ' application or the initial True.
-                                updateDb = f.ProcessApplication(r_reader("templateid"), r_reader, m_strConnection, v_strID)
+                                ' Any row processed successfully marks the application.
+                                updateDb = f.ProcessApplication(r_reader("templateid"), r_reader, m_strConnection, v_strID) Or updateDb
                                 f.UpdateSASField(strserail, m_strConnection)
                             End If
 
@@ -434,22 +437,24 @@ Public Class mainform
                         ' Version 1.2 only. This adds the documents to the m_objSAPApplication
                         ' built in the read loop above. It must come after r_reader.Close, because
                         ' one OleDb connection cannot run a second command while a reader is open.
-                        updateDb = ProcessBCApplication(strserail, v_strID, v_NumNotProcessed, recordsvisible)
+                        ' An application of no supported type is neither sent nor marked.
+                        updateDb = m_objSAPApplication IsNot Nothing AndAlso ProcessBCApplication(strserail, v_strID, v_NumNotProcessed, recordsvisible)
                     End If
 
                     If updateDb Then
 
                         ' This sets Processed to -1 (Jet True) on every archive row of the serial,
                         ' which moves it from the unprocessed list to the processed list.
-                        v_uid = "update archive set processed = -1, processedwhen = #" & Now().ToString & "# where [serialnumber] = ?"
+                        v_uid = "update archive set processed = -1, processedwhen = ? where [serialnumber] = ?"
                         Dim v_command2 As OleDbCommand
                         v_command2 = New OleDbCommand(v_uid)
                         v_Command.Connection = m_objConnection
                         v_Command.CommandType = CommandType.Text
                         v_Command.CommandText = v_uid
-                        ' Clearing drops the select's serial parameter before it is added again
-                        ' for the update.
+                        ' Clearing drops the select's serial parameter before the date and the
+                        ' serial are added, in the order of the ? marks.
                         v_Command.Parameters.Clear()
+                        v_Command.Parameters.AddWithValue("@processedwhen", Now())
                         v_Command.Parameters.AddWithValue("@serialnumber", strserail)
                         ' The connection may have been closed by the CloseConnection reader in
                         ' ProcessBCApplication.
@@ -478,6 +483,10 @@ Public Class mainform
             ResolutionError.detailedError(e1.Message.ToString + vbNewLine + e1.StackTrace, "Processing application", False)
 
         Finally
+            ' A reader left open by an error is closed, and so is the connection, which the next
+            ' run opens again on the database then displayed.
+            If Not r_reader Is Nothing Then r_reader.Close()
+            m_objConnection.Close()
             ' The finally block reloads the unprocessed list even after an error, so serials
             ' already marked processed drop out.
             BtnDisplay_Click(sender, e)
@@ -521,6 +530,7 @@ Public Class mainform
             v_interoperability = l_objSMTPEMail.CreateCABFile(r_strErr, r_strImageReference)
             If v_interoperability <> 1 Then
                 MsgBox("Error creating CAB file" & r_strErr & r_strImageReference)
+                r_reader.Close()
                 Return False
             End If
 

@@ -91,6 +91,7 @@ Public Class mainform
         Dim v_adoconnection As New ADODB.Connection
         If Not System.IO.File.Exists(r_selectedDB) Then
             ResolutionError.detailedError("Database " & r_selectedDB & " does not exist", "Selecting Database", False)
+            m_isDatabaseCorrect = False
             Exit Function
         Else
             ' The connection is built from txtDBlocation.Text, not the parameter. Callers pass
@@ -243,10 +244,10 @@ Public Class mainform
                 boolColumn.DataType = System.Type.GetType("System.Boolean")
                 boolColumn.ColumnName = checkheading
                 boolColumn.DefaultValue = True
-                ' Clear empties rows but keeps columns. On a later display the column already
-                ' exists and Add throws, so the flag stops the tick column being moved a second
-                ' time.
-                m_objDataSet.Tables("ApplicationsReady").Columns.Add(boolColumn)
+                ' Clear empties rows but keeps columns, so on a later display the column already
+                ' exists and is not added again. Rebinding rebuilds the grid columns in table
+                ' order, so the tick column is moved to the front on every display.
+                If Not m_objDataSet.Tables("ApplicationsReady").Columns.Contains(checkheading) Then m_objDataSet.Tables("ApplicationsReady").Columns.Add(boolColumn)
             Catch ex As Exception
                 fieldaddedsuccess = False
 
@@ -315,7 +316,7 @@ Public Class mainform
         'takes the string and populates all records within the same document with the same data
 
         Dim v_applicantInfo As Object
-        Dim objConn As System.Data.OleDb.OleDbConnection
+        Dim objConn As New System.Data.OleDb.OleDbConnection(m_strConnection)
         Dim suspremeAdapter As System.Data.OleDb.OleDbDataAdapter
         Dim dsDataPackage As New System.Data.DataSet
         Dim v_strSQL As String
@@ -393,12 +394,13 @@ Public Class mainform
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Setting up buttons and labels", False)
         End Try
+        Dim l_reader As System.Data.OleDb.OleDbDataReader
         Try
 
             Dim l_sqlcommand As OleDb.OleDbCommand
-            Dim l_reader As System.Data.OleDb.OleDbDataReader
-            ' The connection string is applied only while the connection is closed. Once open, it
-            ' stays on the file it was first opened with across later clicks.
+            ' The connection is closed when it is on another file than the one last displayed, so
+            ' the connection string is applied again before it is reopened.
+            If m_objConnection.ConnectionString <> m_strConnection Then m_objConnection.Close()
             If m_objConnection.State = ConnectionState.Closed Then
                 m_objConnection.ConnectionString = m_strConnection
                 m_objConnection.Open()
@@ -406,13 +408,15 @@ Public Class mainform
             For loopCount = 0 To m_objDataSet.Tables(0).Rows.Count - 1
                 lblRecordstoProcessVal.Text = loopCount + 1
                 Me.Update()
-                ' Grid row 0 is the fixed header, so table row loopCount is shown on grid row
-                ' loopCount + 1. Grid column 1 holds the "Process ?" tick after the column move in
-                ' BtnDisplay_Click. This pairing assumes the grid rows stay in table order.
-                If DataGrid1.Cols(1).Item(loopCount + 1) Then
+                ' The "Process ?" tick is read from the same table row as the serial number, so the
+                ' grid's row order and column order do not matter.
+                If m_objDataSet.Tables(0).Rows(loopCount).Item("Process ?") Then
 
 
                     v_serialnumber = m_objDataSet.Tables(0).Rows(loopCount).Item(0)
+                    ' Both are reset for each application, so nothing is left over from the previous one.
+                    m_objSAPApplication = Nothing
+                    updateDb = False
                     Dim strsql As String = "select * from archive where [serialnumber] = ? and templateid <> 'unknown' "
                     l_sqlcommand = New System.Data.OleDb.OleDbCommand(strsql, m_objConnection)
                     l_sqlcommand.CommandType = CommandType.Text
@@ -432,7 +436,8 @@ Public Class mainform
                                 If InStr(System.Configuration.ConfigurationSettings.AppSettings("Capture.templateIDs"), l_reader("templateid")) > 0 Then
                                     Dim l_funcs As New functions
 
-                                    updateDb = l_funcs.ProcessApplication(l_reader("templateid"), l_reader, m_strConnection, v_intUID)
+                                    ' Any record processed successfully marks the application.
+                                    updateDb = l_funcs.ProcessApplication(l_reader("templateid"), l_reader, m_strConnection, v_intUID) Or updateDb
                                 End If
                             Case "1.2"
                                 Dim l_funcs As New functions
@@ -467,13 +472,16 @@ Public Class mainform
                         Case "1.2"
 
                             ' This relies on m_objSAPApplication having been built by the 1.2
-                            ' branch in the reader loop above. It adds to the two counters by
-                            ' reference.
-                            updateDb = ProcessBCApplication(v_serialnumber, v_intUID, v_unprocessedPDFs, v_processedPDFs)
+                            ' branch in the reader loop above. An application without one is
+                            ' neither sent nor marked. It adds to the two counters by reference.
+                            updateDb = m_objSAPApplication IsNot Nothing AndAlso ProcessBCApplication(v_serialnumber, v_intUID, v_unprocessedPDFs, v_processedPDFs)
+
+                        Case "1.3"
+                            If updateDb Then v_processedPDFs = v_processedPDFs + 1
 
                     End Select
-                    ' updateDb is a field, so it holds the last value assigned by either version
-                    ' branch for this or an earlier application.
+                    ' updateDb was reset for this application above, so only this application's
+                    ' result decides the update.
                     If updateDb = True Then
 
                         ' A processed value of -1 is the Jet yes/no value that
@@ -525,6 +533,9 @@ Public Class mainform
             ResolutionError.detailedError(exy.Message.ToString & vbCrLf & exy.StackTrace, "Processing application", False)
 
         Finally
+            ' A reader left open by an error in the read loop is closed, so later runs can use the
+            ' connection.
+            If Not l_reader Is Nothing Then l_reader.Close()
             ' This refresh runs on both success and failure, so the grid always shows what is
             ' still unprocessed.
             BtnDisplay_Click(sender, e)
@@ -588,6 +599,7 @@ Public Class mainform
             ' marked processed.
             If longret <> 1 Then
                 MsgBox("Error creating CAB file" & strCABFullPath & imageReference)
+                reader.Close()
                 ProcessBCApplication = False
                 Exit Function
             End If
