@@ -65,15 +65,27 @@ INSERT INTO archive (serialnumber, is_buildingnotice, APP_SURNAME, commencement_
     End Sub
 
     <Fact>
-    Public Sub ARowWithNoSupportedFlagIsReported()
+    Public Sub ARowWithNoSupportedFlagIsReportedAndNotSent()
         Dim archive As New Archive("INSERT INTO archive (serialnumber, templateid, created, imagereference) VALUES ('1008', '52001', '2026-12-09 09:00:00', '1008-1.tif');")
         Using mail As New SmtpListener, form = OpenOn(archive, mail.Server)
-            form.DataGrid1.SetCellCheck(1, 1, C1.Win.C1FlexGrid.CheckEnum.Unchecked)
             SetSetting("Resolution.Verbose", "True")
             Dim dialogs = AnswerDialogs(Sub() form.RibbonButton4.PerformClick())
 
             Assert.Contains("Application type not currently supported", dialogs(0))
-            Assert.Equal("0", archive.Sql("SELECT processed FROM archive WHERE serialnumber = '1008'"))
+            Assert.Equal("-1" & vbLf & "0", archive.Sql("SELECT min(processed) FROM archive WHERE serialnumber IN ('1003', '1008') GROUP BY serialnumber ORDER BY serialnumber"))
+            Assert.Equal(1, mail.Messages.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnImageThatCannotBePackedLeavesTheNextApplicationToBeProcessed()
+        Dim archive As New Archive(Applications)
+        Using mail As New SmtpListener, form = OpenOn(archive, mail.Server)
+            File.Delete(Configuration.ConfigurationManager.AppSettings("Capture.FileLocation") & "1003-2.tif")
+            AnswerDialogs(Sub() form.RibbonButton4.PerformClick())
+
+            Assert.Equal("0" & vbLf & "-1", archive.Sql("SELECT max(processed) FROM archive WHERE serialnumber IN ('1003', '1007') GROUP BY serialnumber ORDER BY serialnumber"))
+            Assert.Equal(1, mail.Messages.Count)
         End Using
     End Sub
     <Fact>

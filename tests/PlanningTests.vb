@@ -17,7 +17,10 @@ INSERT INTO archive (serialnumber, is_PlanningApplication, fld1, fld2, fld3, fld
             form.RibbonButton3.PerformClick()
             Assert.Equal("1006", form.DataGrid1(2, 2))
             form.DataGrid1.SetCellCheck(2, 1, C1.Win.C1FlexGrid.CheckEnum.Unchecked)
+            ' Dates are stored as they are also where the day comes first.
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
             form.RibbonButton4.PerformClick()
+            Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
 
             Dim folder = Path.Combine(storage, "GeneratedOutput", "1001")
             Dim application = XDocument.Load(Path.Combine(folder, "NWC-999-1001.XML")).Root
@@ -38,15 +41,26 @@ INSERT INTO archive (serialnumber, is_PlanningApplication, fld1, fld2, fld3, fld
             Assert.Equal("-1|1|5", archive.Sql("SELECT min(processed), min(SAS_Status), count(*) FROM archive WHERE serialnumber = '1001'"))
             Dim written = storage & "\GeneratedOutput\1001\"
             Assert.Equal("FullplanningXML|" & written & "NWC-999-1001.XML" & vbLf & "PlanningXML|" & written & "Planning.XML", archive.Sql("SELECT description, filename FROM archive WHERE serialnumber = '1001' AND templateid = '40001' ORDER BY recordid"))
+            Dim today = Now.ToString("yyyy-MM-dd")
+            Assert.Equal("5|5|2", archive.Sql("SELECT sum(date(processedwhen) = '" & today & "'), sum(date(SAS_ToProcess) = '" & today & "'), sum(date(created) = '" & today & "') FROM archive WHERE serialnumber = '1001'"))
             Assert.Equal("0|", archive.Sql("SELECT processed, SAS_Status FROM archive WHERE serialnumber = '1006'"))
             Assert.False(Directory.Exists(Path.Combine(storage, "GeneratedOutput", "1006")))
 
             Assert.Contains(Directory.GetFiles(Configuration.ConfigurationManager.AppSettings("LogDir"), "*", SearchOption.AllDirectories), Function(f) File.GetLastWriteTime(f) >= started)
+            Dim traced = File.ReadAllLines(Path.Combine(Configuration.ConfigurationManager.AppSettings("LogDir"), "Unknown", Now.ToString("yyyyMMdd"), "WW.TRC.txt")).Last(Function(l) l.Contains("(FullplanningXML)"))
+            Assert.Contains("Method Name: ApplicationSubmission,", traced)
             Assert.Equal(2, form.DataGrid1.Rows.Count)
             Assert.Equal("1006", form.DataGrid1(1, 2))
             form.RibbonButton5.PerformClick()
             Assert.Equal("1001", form.DataGrid2(1, 2))
             Assert.Equal("Submission generated", form.DataGrid2(1, 1))
+
+            ' After choosing another database, processing reads and marks that one.
+            Dim other As New Archive
+            form.txtDBlocation.Text = other.Path
+            form.RibbonButton3.PerformClick()
+            form.RibbonButton4.PerformClick()
+            Assert.Equal("-1", other.Sql("SELECT min(processed) FROM archive WHERE serialnumber = '1001'"))
         End Using
     End Sub
 End Class
@@ -70,6 +84,19 @@ Public Class PlanningFailureTests
         End Using
         Dim traces = Directory.GetFiles(logs, "*.txt", SearchOption.AllDirectories).Select(AddressOf File.ReadAllText)
         Assert.Contains(traces, Function(t) t.Contains("Failed to Process application for UID = NWC-999-1001"))
+    End Sub
+
+    <Fact>
+    Public Sub AnApplicationWithoutItsFormsFirstPageIsLeftUnprocessed()
+        SetSetting("Capture.Storage.Location", NewFolder())
+        Archive.UseMetaData("UPDATE AppFormPages SET PageNumber = '3' - PageNumber;")
+        Dim scanned As New Archive
+        Using form = ListTests.OpenOn(scanned)
+            form.RibbonButton3.PerformClick()
+            form.RibbonButton4.PerformClick()
+
+            Assert.Equal("0|3", scanned.Sql("SELECT max(processed), count(*) FROM archive WHERE serialnumber = '1001'"))
+        End Using
     End Sub
 
     <Fact>

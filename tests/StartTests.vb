@@ -31,5 +31,12 @@ Public Class StartTests
         Assert.Equal("Capture", log.DocumentElement.Name)
         Dim messages = log.SelectNodes("/Capture/Error/Message").Cast(Of XmlNode)().Select(Function(n) n.InnerText).ToList()
         Assert.Equal({"first " & vbCrLf & "Reading", "second " & vbCrLf & "Writing"}, messages)
+
+        ' Two logs open on the same file keep each other's entries.
+        Dim one As New GUI.RSObject("Error", folder, "Capture"), other As New GUI.RSObject("Error", folder, "Capture")
+        one.WriteError("third")
+        other.WriteError("fourth")
+        log.Load(Path.Combine(folder, "Error.Log"))
+        Assert.Equal(4, log.SelectNodes("/Capture/Error").Count)
     End Sub
 End Class

@@ -132,9 +132,9 @@ Namespace GUI
                 If objFoundRow Is Nothing Then
                     objFoundRow = DocumentsTable.NewRow
 
-                    DocumentsTable.Rows.Add(objFoundRow)
-
+                    ' The key column is named before the row is added, as the key allows no empty name.
                     objFoundRow.Item(m_strFILENAME_XML_TAG) = v_strFileName
+                    DocumentsTable.Rows.Add(objFoundRow)
 
                     Return v_strFileName
                 Else

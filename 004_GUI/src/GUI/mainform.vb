@@ -389,7 +389,9 @@ Public Class mainform
 
                     v_uid = "select * from archive where [serialnumber] = ? and templateid <> 'unknown' "
 
-
+                    ' A CloseConnection reader in ProcessBCApplication closes the connection, also
+                    ' for an application that is not marked processed.
+                    If m_objConnection.State = ConnectionState.Closed Then m_objConnection.Open()
                     Dim v_Command As OleDbCommand = New OleDbCommand(v_uid, m_objConnection)
                     v_Command.Parameters.AddWithValue("@serialnumber", strserail)
 
