@@ -801,7 +801,7 @@ Namespace GUI
 
         ''' <summary>
         ''' Runs "cabarc N cabfile file" in the CAB tool's folder. Returns 1 when the CAB file was
-        ''' made, else the tool's exit code, or -1 when it could not run; failures go to the error log.
+        ''' made, else -1; failures go to the error log.
         ''' </summary>
         Public Function CreateCABFile(v_strCABFullPath As String, v_strFileName As String) As Long
             Try
@@ -809,7 +809,7 @@ Namespace GUI
                 objProcess.WaitForExit()
                 If objProcess.ExitCode = 0 AndAlso System.IO.File.Exists(v_strCABFullPath) Then Return 1
                 Call New RSObject(m_strErrorLogDirectory, m_strApplicationName).WriteError("cabarc exited " & objProcess.ExitCode & " for " & v_strFileName)
-                Return objProcess.ExitCode
+                Return -1
             Catch ex As Exception
                 Call New RSObject(m_strErrorLogDirectory, m_strApplicationName).WriteError(ex.ToString)
                 Return -1
