@@ -316,7 +316,8 @@ Public Class functions
     ''' Builds the Resolution XML from the master-template rows of this serial number, saves it with
     ''' a CAB file and a Planning.XML wrapper under GeneratedOutput\&lt;serial&gt;\, then mails
     ''' every CAB file and the wrapper. When no master-template row yields data, nothing is written
-    ''' or sent and the function still returns True. Any exception is logged and gives False.
+    ''' or sent and the function returns False, as it does when the mail is not sent. Any exception
+    ''' is logged and gives False.
     ''' </summary>
     Private Function ApplicationSubmission(ByRef r_objdatareader As OleDbDataReader, ByRef r_connstring As String, ByRef r_strUID As String) As Boolean
         Dim l_template As String
@@ -505,12 +506,13 @@ Public Class functions
                 l_fileLocation = System.Configuration.ConfigurationSettings.AppSettings("Capture.FileLocation")
                 ' The subject is the UID in braces, e.g. UID 42 gives "{42}", and the body is
                 ' empty. The recipient is the form's SendToEmailAddress looked up above.
-                m_CaptureCommon.send(l_TobeSentTo, l_fromAddress, "{" + r_strUID.ToString + "}", "", l_smtpserver, l_CABDetails)
+                ' A package that was not sent is not reported as processed.
+                If m_CaptureCommon.send(l_TobeSentTo, l_fromAddress, "{" + r_strUID.ToString + "}", "", l_smtpserver, l_CABDetails) <> Resolution.Common.SMTPEMail.ClassResult.OK Then Return False
 
 
             End If
 
-            Return True
+            Return bSomethingReadFromArchive
         Catch
             ResolutionError.detailedError(Err.Description, "Template Match function", False)
             Return False
