@@ -595,6 +595,8 @@ Public Class CaptureCommon
         Dim m_objUpdateConnection As OleDbConnection
 
         Try
+            ' The readers hold their own connections, so the updates run on one of their own.
+            m_objUpdateConnection = MakeArchiveDataConnection(m_strconnection)
             For l_intTemplateLoop = 0 To m_strTemplateidarray.Length - 1
                 v_singletemplateID = m_strTemplateidarray(l_intTemplateLoop)
                 'For each form read in the unconsolidated Records.
@@ -626,13 +628,10 @@ Public Class CaptureCommon
                                     End If
                                     If m_blnupdateField = True Then
                                         m_strArchiveSQL = "update archive set " & m_strfieldname & " = ? where recordid = ?"
-                                        ' The readers hold their own connections, so the update runs on a new one.
-                                        m_objUpdateConnection = MakeArchiveDataConnection(m_strconnection)
                                         Dim l_objUpdateCommand As New OleDbCommand(m_strArchiveSQL, m_objUpdateConnection)
                                         l_objUpdateCommand.Parameters.AddWithValue("?", m_objtargetReadingRS(m_intFieldcount))
                                         l_objUpdateCommand.Parameters.AddWithValue("?", m_objArchiveRS("recordid"))
                                         l_objUpdateCommand.ExecuteNonQuery()
-                                        m_objUpdateConnection.Close()
                                     End If
                                 End If
                             End If
@@ -644,8 +643,9 @@ Public Class CaptureCommon
                 m_objArchiveRS.Close()
             Next
         Catch ex As Exception
-            If m_objUpdateConnection IsNot Nothing Then m_objUpdateConnection.Close()
             ResolutionError.detailedError(ex.Message, "consolidating fields", False)
+        Finally
+            If m_objUpdateConnection IsNot Nothing Then m_objUpdateConnection.Close()
         End Try
     End Sub
 

@@ -398,9 +398,8 @@ Public Class mainform
         Try
 
             Dim l_sqlcommand As OleDb.OleDbCommand
-            ' The connection is closed when it is on another file than the one last displayed, so
-            ' the connection string is applied again before it is reopened.
-            If m_objConnection.ConnectionString <> m_strConnection Then m_objConnection.Close()
+            ' The connection is closed at the end of each run, so the connection string of the
+            ' database last displayed is applied here.
             If m_objConnection.State = ConnectionState.Closed Then
                 m_objConnection.ConnectionString = m_strConnection
                 m_objConnection.Open()
@@ -533,9 +532,10 @@ Public Class mainform
             ResolutionError.detailedError(exy.Message.ToString & vbCrLf & exy.StackTrace, "Processing application", False)
 
         Finally
-            ' A reader left open by an error in the read loop is closed, so later runs can use the
-            ' connection.
+            ' A reader left open by an error in the read loop is closed, and so is the connection,
+            ' which the next run opens again on the database then displayed.
             If Not l_reader Is Nothing Then l_reader.Close()
+            m_objConnection.Close()
             ' This refresh runs on both success and failure, so the grid always shows what is
             ' still unprocessed.
             BtnDisplay_Click(sender, e)
