@@ -116,7 +116,7 @@ Public Class mainform
 
                 v_conn1.Open(m_strConnection)
             Catch e As Exception
-                ResolutionError.detailedError(e.Message.ToString + ":" + e.StackTrace.ToString, "Error connecting to database" + m_strConnection, False)
+                ResolutionError.detailedError(e.Message + ":" + e.StackTrace, "Error connecting to database" + m_strConnection, False)
                 m_isDatabaseCorrect = False
                 Return False
             End Try
@@ -133,7 +133,7 @@ Public Class mainform
 
 
             Catch ex As Exception
-                ResolutionError.detailedError(ex.Message.ToString + ":" + ex.StackTrace.ToString, "Processing Display of Data in Database", False)
+                ResolutionError.detailedError(ex.Message + ":" + ex.StackTrace, "Processing Display of Data in Database", False)
                 m_isDatabaseCorrect = False
             Finally
                 v_conn1.Close()
@@ -189,12 +189,11 @@ Public Class mainform
 
 
                 Try
-                    cn = Nothing
                     cn = New System.Data.OleDb.OleDbConnection(m_strConnection)
                     Dim fTemplate As New functions
                     fTemplate.PopulateTemplateIDs(m_strConnection)
                 Catch ex1 As Exception
-                    ResolutionError.detailedError(ex1.Message.ToString + ":" + ex1.StackTrace.ToString, "Processing Display of Data in Database", False)
+                    ResolutionError.detailedError(ex1.Message + ":" + ex1.StackTrace, "Processing Display of Data in Database", False)
                 End Try
 
 
@@ -300,7 +299,7 @@ Public Class mainform
                 ResolutionError.detailedError("Database is not in correct format", "assessing Database structure", False)
             End If
         Catch ex As Exception
-            ResolutionError.detailedError(ex.Message.ToString + ":" + ex.StackTrace.ToString, "Processing Display of Data in Database", False)
+            ResolutionError.detailedError(ex.Message + ":" + ex.StackTrace, "Processing Display of Data in Database", False)
         Finally
         End Try
     End Sub
@@ -347,13 +346,12 @@ Public Class mainform
     ''' when updateDb is True.
     ''' </summary>
     Private Sub BtnProcess_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim strserail As String = ""
+        Dim strserial As String = ""
         Dim l_version As String
-        Dim v_uid As String
+        Dim l_sql As String
         Dim v_strID As String
-        Dim v_NumProcessed, v_NumNotProcessed, v_Count, recordsvisible As Integer
+        Dim v_NumProcessed, v_NumNotProcessed, recordsvisible As Integer
         Dim r_reader As OleDbDataReader
-        Dim ds As New DataSet
         v_NumProcessed = 0
         v_NumNotProcessed = 0
         recordsvisible = 0
@@ -380,26 +378,26 @@ Public Class mainform
                 ' Column 1 is the "Process ?" checkbox and column 2 the serial number, as arranged
                 ' in BtnDisplay_Click.
                 If CBool(DataGrid1.Cols(1)(v_NumProcessed + 1)) Then
-                    strserail = DataGrid1.Cols(2)(v_NumProcessed + 1)
-                    addStatusRow("Processing application: " + strserail)
+                    strserial = DataGrid1.Cols(2)(v_NumProcessed + 1)
+                    addStatusRow("Processing application: " + strserial)
                     ' Both are reset for each application, so nothing is left over from the previous one.
                     updateDb = False
                     m_objSAPApplication = Nothing
 
 
-                    v_uid = "select * from archive where [serialnumber] = ? and templateid <> 'unknown' "
+                    l_sql = "select * from archive where [serialnumber] = ? and templateid <> 'unknown' "
 
                     ' A CloseConnection reader in ProcessBCApplication closes the connection, also
                     ' for an application that is not marked processed.
                     If m_objConnection.State = ConnectionState.Closed Then m_objConnection.Open()
-                    Dim v_Command As OleDbCommand = New OleDbCommand(v_uid, m_objConnection)
-                    v_Command.Parameters.AddWithValue("@serialnumber", strserail)
+                    Dim v_Command As OleDbCommand = New OleDbCommand(l_sql, m_objConnection)
+                    v_Command.Parameters.AddWithValue("@serialnumber", strserial)
 
                     v_Command.CommandType = CommandType.Text
                     r_reader = v_Command.ExecuteReader()
                     ' Submission id: with CouncilID "ABC" and serial 1234 this gives
                     ' "ABC-999-1234".
-                    v_strID = ConfigurationManager.AppSettings("Capture.CouncilID") & "-999-" & strserail
+                    v_strID = ConfigurationManager.AppSettings("Capture.CouncilID") & "-999-" & strserial
 
                     While r_reader.Read()
                         l_version = ConfigurationManager.AppSettings("Capture.Version")
@@ -411,7 +409,7 @@ Public Class mainform
 
                                 ' Any row processed successfully marks the application.
                                 updateDb = f.ProcessApplication(r_reader("templateid"), r_reader, m_strConnection, v_strID) Or updateDb
-                                f.UpdateSASField(strserail, m_strConnection)
+                                f.UpdateSASField(strserial, m_strConnection)
                             End If
 
                         ElseIf l_version = "1.2" Then
@@ -440,24 +438,22 @@ Public Class mainform
                         ' built in the read loop above. It must come after r_reader.Close, because
                         ' one OleDb connection cannot run a second command while a reader is open.
                         ' An application of no supported type is neither sent nor marked.
-                        updateDb = m_objSAPApplication IsNot Nothing AndAlso ProcessBCApplication(strserail, v_strID, v_NumNotProcessed, recordsvisible)
+                        updateDb = m_objSAPApplication IsNot Nothing AndAlso ProcessBCApplication(strserial, v_strID, v_NumNotProcessed, recordsvisible)
                     End If
 
                     If updateDb Then
 
                         ' This sets Processed to -1 (Jet True) on every archive row of the serial,
                         ' which moves it from the unprocessed list to the processed list.
-                        v_uid = "update archive set processed = -1, processedwhen = ? where [serialnumber] = ?"
-                        Dim v_command2 As OleDbCommand
-                        v_command2 = New OleDbCommand(v_uid)
+                        l_sql = "update archive set processed = -1, processedwhen = ? where [serialnumber] = ?"
                         v_Command.Connection = m_objConnection
                         v_Command.CommandType = CommandType.Text
-                        v_Command.CommandText = v_uid
+                        v_Command.CommandText = l_sql
                         ' Clearing drops the select's serial parameter before the date and the
                         ' serial are added, in the order of the ? marks.
                         v_Command.Parameters.Clear()
                         v_Command.Parameters.AddWithValue("@processedwhen", Now())
-                        v_Command.Parameters.AddWithValue("@serialnumber", strserail)
+                        v_Command.Parameters.AddWithValue("@serialnumber", strserial)
                         ' The connection may have been closed by the CloseConnection reader in
                         ' ProcessBCApplication.
                         If m_objConnection.State = ConnectionState.Closed Then
@@ -465,11 +461,11 @@ Public Class mainform
                         End If
                         ' Zero rows affected means no archive row had this serial.
                         If v_Command.ExecuteNonQuery() = 0 Then
-                            MsgBox("Failed to update record " & v_uid)
+                            MsgBox("Failed to update record " & l_sql)
                         End If
                     End If
 
-                    addStatusRow("Completed processing for " & strserail)
+                    addStatusRow("Completed processing for " & strserial)
                 Else
                     v_NumNotProcessed = v_NumNotProcessed + 1
                 End If
@@ -482,7 +478,7 @@ Public Class mainform
             BtnDisplay_Click(sender, e)
 
         Catch e1 As Exception
-            ResolutionError.detailedError(e1.Message.ToString + vbNewLine + e1.StackTrace, "Processing application", False)
+            ResolutionError.detailedError(e1.Message + vbNewLine + e1.StackTrace, "Processing application", False)
 
         Finally
             ' A reader left open by an error is closed, and so is the connection, which the next
@@ -501,19 +497,18 @@ Public Class mainform
     ''' its details, writes the XML under the serial's output folder, then mails the package. Returns
     ''' True only when the package was sent.
     ''' </summary>
-    Private Function ProcessBCApplication(ByVal v_strserail As String, ByVal v_struid As String, ByRef IntNonProcessed As Integer, ByRef IntProcessed As Integer) As Boolean
-        Dim r_strErr As String
-        Dim v_interoperability As Long
-        Dim v_strDocumentID As String
+    Private Function ProcessBCApplication(ByVal v_strserial As String, ByVal v_struid As String, ByRef IntNonProcessed As Integer, ByRef IntProcessed As Integer) As Boolean
+        Dim l_strCABFullPath As String
+        Dim l_cabResult As Long
         Dim r_strEmailErrorLocation As String
         Dim r_strCABARCDirectory As String
         Dim r_reader As OleDbDataReader
         Dim v_commandtext As String
-        Dim r_strImageReference, r_strImageName, r_strCheckDocumentName As String
+        Dim r_strImageReference, r_strImageName As String
         v_commandtext = "select * from archive where [serialnumber] = ?"
 
         Dim v_Command As OleDbCommand = New OleDbCommand(v_commandtext, m_objConnection)
-        v_Command.Parameters.AddWithValue("@serialnumber", v_strserail)
+        v_Command.Parameters.AddWithValue("@serialnumber", v_strserial)
         v_Command.CommandType = CommandType.Text
         ' CloseConnection closes m_objConnection when this reader closes, so later callers check
         ' State and reopen it.
@@ -527,18 +522,17 @@ Public Class mainform
             ' trailing separator. For example, "C:\scans\" + "a\b.tif" gives the name "b.tif".
             r_strImageReference = m_strFileLocation & r_reader("imagereference")
             r_strImageName = Path.GetFileName(r_strImageReference)
-            r_strCheckDocumentName = SAPApplication.CheckDocumentName(r_strImageName)
-            r_strErr = l_objSMTPEMail.GetCABFileFullPath(r_strImageReference)
-            v_interoperability = l_objSMTPEMail.CreateCABFile(r_strErr, r_strImageReference)
-            If v_interoperability <> 1 Then
-                MsgBox("Error creating CAB file" & r_strErr & r_strImageReference)
+            l_strCABFullPath = l_objSMTPEMail.GetCABFileFullPath(r_strImageReference)
+            l_cabResult = l_objSMTPEMail.CreateCABFile(l_strCABFullPath, r_strImageReference)
+            If l_cabResult <> 1 Then
+                MsgBox("Error creating CAB file" & l_strCABFullPath & r_strImageReference)
                 r_reader.Close()
                 Return False
             End If
 
             ' Documents are keyed by file name alone, so two rows whose images share a file name
             ' in different folders use the same key.
-            v_strDocumentID = m_objSAPApplication.DocumentAdd(r_strImageName)
+            m_objSAPApplication.DocumentAdd(r_strImageName)
 
 
             Try
@@ -564,7 +558,7 @@ Public Class mainform
 
 
         ' With Storage.Location "D:\out" and serial 1234 this is "D:\out\generatedoutput\1234\".
-        l_output_directory = ConfigurationManager.AppSettings("Capture.Storage.Location") & "\generatedoutput\" & v_strserail & "\"
+        l_output_directory = ConfigurationManager.AppSettings("Capture.Storage.Location") & "\generatedoutput\" & v_strserial & "\"
         If Not System.IO.Directory.Exists(l_output_directory) Then
             System.IO.Directory.CreateDirectory(l_output_directory)
         End If
@@ -597,7 +591,7 @@ Public Class mainform
         PleaseWait.Visible = True
         Refresh()
 
-        Dim v_int1 As Integer
+        Dim ccol As Integer
         Dim cn As System.Data.OleDb.OleDbConnection
         Dim m_ds As New DataSet
 
@@ -619,12 +613,11 @@ Public Class mainform
 
 
                 Try
-                    cn = Nothing
                     cn = New System.Data.OleDb.OleDbConnection(m_strConnection)
                     Dim fTemplate As New functions
                     fTemplate.PopulateTemplateIDs(m_strConnection)
                 Catch ex1 As Exception
-                    ResolutionError.detailedError(ex1.Message.ToString + ":" + ex1.StackTrace.ToString, "Processing Display of Data in Database", False)
+                    ResolutionError.detailedError(ex1.Message + ":" + ex1.StackTrace, "Processing Display of Data in Database", False)
                 End Try
 
 
@@ -658,7 +651,7 @@ Public Class mainform
                 da.Fill(m_ds, "ApplicationsReady")
 
 
-                Dim f2 As New functions
+                Dim f As New functions
                 Try
                     Dim v_statusString As String = "Submission Status"
                     Dim v_datacol As New DataColumn
@@ -677,17 +670,17 @@ Public Class mainform
                 ' SAS_Status, 10 SAS_ToProcess.
                 DataGrid2.Cols.Move(10, 1)
 
-                Dim f As New Common
+                Dim l_common As New Common
 
 
                 Dim l_styleDate As C1.Win.C1FlexGrid.CellStyle = DataGrid2.Styles.Add("DateStyle")
                 l_styleDate.Format = "dd-MMM-yyyy HH:mm"
-                Dim l_cn As OleDbConnection = f.MakeMetaDataConnection
+                Dim l_cn As OleDbConnection = l_common.MakeMetaDataConnection
                 DataGrid2.Cols(9).DataType = GetType(System.String)
                 For i As Integer = 1 To DataGrid2.Rows.Count - 1
                     If ConfigurationManager.AppSettings("Capture.Version") = "1.3" Then
                         Try
-                            DataGrid2.Rows(i).Item(4) = f2.getapplicantInfo(DataGrid2.Rows(i).Item(3), DataGrid2.Rows(i).Item(2), m_strConnection, l_cn)
+                            DataGrid2.Rows(i).Item(4) = f.getapplicantInfo(DataGrid2.Rows(i).Item(3), DataGrid2.Rows(i).Item(2), m_strConnection, l_cn)
                         Catch ex As Exception
 
                         End Try
@@ -695,7 +688,7 @@ Public Class mainform
                     End If
 
                     Try
-                        DataGrid2.Rows(i).Item(3) = f2.getTemplateType(DataGrid2.Rows(i).Item(3))
+                        DataGrid2.Rows(i).Item(3) = f.getTemplateType(DataGrid2.Rows(i).Item(3))
 
                     Catch ex As Exception
                     End Try
@@ -704,7 +697,7 @@ Public Class mainform
 
                         ' The raw SAS_Status in column 9 is translated into column 1. If the
                         ' translation fails, the cell shows "Unable to determine".
-                        DataGrid2.Rows(i).Item(1) = f2.getSASStatus(DataGrid2.Rows(i).Item(9))
+                        DataGrid2.Rows(i).Item(1) = f.getSASStatus(DataGrid2.Rows(i).Item(9))
                     Catch SASerr As Exception
                         DataGrid2.Rows(i).Item(1) = "Unable to determine"
 
@@ -717,8 +710,8 @@ Public Class mainform
                 Next
 
                 ' The table has 10 columns here, so grid columns 2 to 10 are locked.
-                For v_int1 = 2 To m_ds.Tables(0).Columns.Count
-                    DataGrid2.Cols(v_int1).AllowEditing = False
+                For ccol = 2 To m_ds.Tables(0).Columns.Count
+                    DataGrid2.Cols(ccol).AllowEditing = False
                 Next
                 DataGrid2.Cols(0).Visible = False
                 Try
@@ -741,7 +734,7 @@ Public Class mainform
 
 
         Catch ex As Exception
-            ResolutionError.detailedError(ex.Message.ToString + ":" + ex.StackTrace.ToString, "Processing Display of Data in Database", False)
+            ResolutionError.detailedError(ex.Message + ":" + ex.StackTrace, "Processing Display of Data in Database", False)
         Finally
         End Try
 
@@ -761,7 +754,7 @@ Public Class mainform
             .Filter = "MS Access Databases|*.mdb"
             .ShowDialog()
             If .FileName <> "" Then
-                ' Setting Text runs the file-exists check in GroupBox3_Enter.
+                ' Setting Text runs the file-exists check in txtDBlocation_TextChanged.
                 txtDBlocation.Text = .FileName
             End If
         End With
@@ -908,10 +901,10 @@ Public Class mainform
     End Sub
 
     ''' <summary>
-    ''' Despite its name, this handles TextChanged, so it runs on every keystroke in the path box
-    ''' and logs a message for each missing path. "c:\" is the designer's initial text.
+    ''' This runs on every keystroke in the path box and logs a message for each missing path.
+    ''' "c:\" is the designer's initial text.
     ''' </summary>
-    Private Sub GroupBox3_Enter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtDBlocation.TextChanged
+    Private Sub txtDBlocation_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtDBlocation.TextChanged
 
         If File.Exists(txtDBlocation.Text) Then
             GroupBox3.BackColor = Color.White

@@ -62,20 +62,20 @@ Public Class mainform
     Private Sub DatabaseDisplayBoxes(ByVal v_configsetting As String)
 
 
-        Dim isEnabled As Boolean
+        Dim btnvisibleValue As Boolean
         Dim visibleValue As Boolean
         Dim lblvisibleValue As Boolean
         If UCase(v_configsetting) = "TRUE" Then
             visibleValue = True
-            isEnabled = True
+            btnvisibleValue = True
             lblvisibleValue = False
         Else
             visibleValue = False
-            isEnabled = False
+            btnvisibleValue = False
             lblvisibleValue = True
         End If
         txtDBlocation.Visible = visibleValue
-        BtnChooseDB.Visible = isEnabled
+        BtnChooseDB.Visible = btnvisibleValue
         lblDBlocation.Visible = lblvisibleValue
 
 
@@ -87,7 +87,6 @@ Public Class mainform
     ''' value on the paths that get past the open.
     ''' </summary>
     Private Function DBValid(ByRef r_selectedDB As String)
-        Dim v_connectionstring As String
         Dim v_adoconnection As New ADODB.Connection
         If Not System.IO.File.Exists(r_selectedDB) Then
             ResolutionError.detailedError("Database " & r_selectedDB & " does not exist", "Selecting Database", False)
@@ -101,7 +100,7 @@ Public Class mainform
             Try
                 v_adoconnection.Open(m_strConnection)
             Catch ex As Exception
-                ResolutionError.detailedError(ex.Message.ToString & ":" & ex.StackTrace.ToString, "Error connecting to database" & m_strConnection, False)
+                ResolutionError.detailedError(ex.Message & ":" & ex.StackTrace, "Error connecting to database" & m_strConnection, False)
                 m_isDatabaseCorrect = False
                 Return False
             End Try
@@ -116,7 +115,7 @@ Public Class mainform
                 fieldexists("created", v_adoconnection)
                 fieldexists("description", v_adoconnection)
             Catch ex As Exception
-                ResolutionError.detailedError(ex.Message.ToString & ":" & ex.StackTrace.ToString, "Processing Display of Data in Database", False)
+                ResolutionError.detailedError(ex.Message & ":" & ex.StackTrace, "Processing Display of Data in Database", False)
                 m_isDatabaseCorrect = False
                 Exit Function
             Finally
@@ -149,21 +148,12 @@ Public Class mainform
 
     Private Sub BtnDisplay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnDisplay.Click
         Dim i As Integer
-        Dim checkStrictly As Boolean = False
 
-        Dim suspremeAdapter As System.Data.OleDb.OleDbDataAdapter
+        Dim dataAdapter As System.Data.OleDb.OleDbDataAdapter
         Dim metaDataConn As OleDb.OleDbConnection
         Dim v_strSQL As String
         Dim objConn As System.Data.OleDb.OleDbConnection
-        Dim intx As Integer
-        Dim metadataFldName As String
-        Dim createNewReference As Boolean
-        Dim v_templateIDList As New ArrayList
-        Dim serialnumber As Integer
-        Dim returnVal As String
-        Dim applicantInfoNumber As String
-        Dim locationInfoName As String
-        Dim locationInfoNumber As String
+        Dim rowIndex As Integer
         Try
             ' DBValid and fieldexists only ever set this flag to False, so it must be reset to
             ' True before each check.
@@ -190,13 +180,12 @@ Public Class mainform
             m_strConnection = "Provider=Microsoft.Jet.OLEDB.4.0; Ole DB Services=-4;Data Source=" & txtDBlocation.Text
             m_objDataSet.Clear()
             Try
-                objConn = Nothing
                 objConn = New OleDb.OleDbConnection(m_strConnection)
                 Dim l_functions As New functions
                 l_functions.PopulateTemplateIDs(m_strConnection)
 
             Catch exp As Exception
-                ResolutionError.detailedError(exp.Message.ToString & ":" & exp.StackTrace.ToString, "Processing Display of Data in Database", False)
+                ResolutionError.detailedError(exp.Message & ":" & exp.StackTrace, "Processing Display of Data in Database", False)
             End Try
             Dim applicant1fld, applicant2fld, Location1fld, Location2fld, Location3fld, worktodofield As String
 
@@ -231,8 +220,8 @@ Public Class mainform
             v_strSQL = v_sqlParts(0) & v_sqlParts(1) & v_sqlParts(2) & v_sqlParts(3)
             m_objDataSet.Clear()
 
-            suspremeAdapter = New System.Data.OleDb.OleDbDataAdapter(v_strSQL, objConn)
-            suspremeAdapter.Fill(m_objDataSet, "ApplicationsReady")
+            dataAdapter = New System.Data.OleDb.OleDbDataAdapter(v_strSQL, objConn)
+            dataAdapter.Fill(m_objDataSet, "ApplicationsReady")
             Dim fieldaddedsuccess As Boolean = True
             Try
                 ' The boolean column is added after Fill, so it becomes the last table column. Its
@@ -264,17 +253,17 @@ Public Class mainform
             Dim l_common As New Common
             metaDataConn = l_common.MakeMetaDataConnection
             ' Row 0 is the header, so data rows start at 1.
-            For serialnumber = 1 To DataGrid1.Rows.Count - 1
+            For rowIndex = 1 To DataGrid1.Rows.Count - 1
                 ' Only version 1.3 fills applicant and location from the metadata lookups.
                 ' Otherwise the joined fields from the query stay.
                 If System.Configuration.ConfigurationSettings.AppSettings("Capture.Version") = "1.3" Then
 
-                    DataGrid1.Rows(serialnumber).Item(4) = funcs.getapplicantInfo(DataGrid1.Rows(serialnumber).Item(3), DataGrid1.Rows(serialnumber).Item(2), m_strConnection, metaDataConn)
-                    DataGrid1.Rows(serialnumber).Item(5) = funcs.getLocationInfo(DataGrid1.Rows(serialnumber).Item(3), DataGrid1.Rows(serialnumber).Item(2), m_strConnection, metaDataConn)
+                    DataGrid1.Rows(rowIndex).Item(4) = funcs.getapplicantInfo(DataGrid1.Rows(rowIndex).Item(3), DataGrid1.Rows(rowIndex).Item(2), m_strConnection, metaDataConn)
+                    DataGrid1.Rows(rowIndex).Item(5) = funcs.getLocationInfo(DataGrid1.Rows(rowIndex).Item(3), DataGrid1.Rows(rowIndex).Item(2), m_strConnection, metaDataConn)
                 End If
                 ' This must follow the two lookups above, because they need the raw template id in
                 ' column 3 before it is replaced by the template type.
-                DataGrid1.Rows(serialnumber).Item(3) = funcs.getTemplateType(DataGrid1.Rows(serialnumber).Item(3))
+                DataGrid1.Rows(rowIndex).Item(3) = funcs.getTemplateType(DataGrid1.Rows(rowIndex).Item(3))
             Next
 
             DataGrid1.Visible = True
@@ -303,7 +292,7 @@ Public Class mainform
 
 
         Catch exy As Exception
-            ResolutionError.detailedError(exy.Message.ToString & ":" & exy.StackTrace.ToString, "Processing Display of Data in Database", False)
+            ResolutionError.detailedError(exy.Message & ":" & exy.StackTrace, "Processing Display of Data in Database", False)
 
         Finally
 
@@ -315,31 +304,31 @@ Public Class mainform
     Private Function ConsolidateField(ByRef r_fieldname As String, ByRef r_Serialnumber As String, ByRef r_templateid As String, ByRef r_recordid As Integer, ByVal v_boolean As Boolean)
         'takes the string and populates all records within the same document with the same data
 
-        Dim v_applicantInfo As Object
+        Dim v_fieldValue As Object
         Dim objConn As New System.Data.OleDb.OleDbConnection(m_strConnection)
-        Dim suspremeAdapter As System.Data.OleDb.OleDbDataAdapter
+        Dim dataAdapter As System.Data.OleDb.OleDbDataAdapter
         Dim dsDataPackage As New System.Data.DataSet
         Dim v_strSQL As String
-        Dim v_applicantstring As String
+        Dim v_fieldString As String
         Try
 
 
             v_strSQL = "select " & r_fieldname & " from archive where templateid = ? and serialnumber = ?"
-            suspremeAdapter = New System.Data.OleDb.OleDbDataAdapter(v_strSQL, objConn)
-            suspremeAdapter.SelectCommand.Parameters.Add(New System.Data.OleDb.OleDbParameter("@templateid", r_templateid))
-            suspremeAdapter.SelectCommand.Parameters.Add(New System.Data.OleDb.OleDbParameter("@serialnumber", r_Serialnumber))
-            suspremeAdapter.Fill(dsDataPackage, "ApplicationsReady")
+            dataAdapter = New System.Data.OleDb.OleDbDataAdapter(v_strSQL, objConn)
+            dataAdapter.SelectCommand.Parameters.Add(New System.Data.OleDb.OleDbParameter("@templateid", r_templateid))
+            dataAdapter.SelectCommand.Parameters.Add(New System.Data.OleDb.OleDbParameter("@serialnumber", r_Serialnumber))
+            dataAdapter.Fill(dsDataPackage, "ApplicationsReady")
 
             If Not IsDBNull(dsDataPackage.Tables(0).Rows(0).Item(0)) Then
-                v_applicantstring = dsDataPackage.Tables(0).Rows(0).Item(0)
-                v_applicantInfo = dsDataPackage.Tables(0).Rows(0).Item(0)
+                v_fieldString = dsDataPackage.Tables(0).Rows(0).Item(0)
+                v_fieldValue = dsDataPackage.Tables(0).Rows(0).Item(0)
                 v_strSQL = "update archive set " & r_fieldname & " = ? where recordid = " & r_recordid
 
                 Dim objCmd1 As New System.Data.OleDb.OleDbCommand(v_strSQL)
                 If v_boolean Then
-                    objCmd1.Parameters.Add(New System.Data.OleDb.OleDbParameter("@value", v_applicantInfo))
+                    objCmd1.Parameters.Add(New System.Data.OleDb.OleDbParameter("@value", v_fieldValue))
                 Else
-                    objCmd1.Parameters.Add(New System.Data.OleDb.OleDbParameter("@value", v_applicantstring))
+                    objCmd1.Parameters.Add(New System.Data.OleDb.OleDbParameter("@value", v_fieldString))
                 End If
                 objCmd1.Connection = objConn
                 If objConn.State = ConnectionState.Closed Then
@@ -357,21 +346,11 @@ Public Class mainform
     End Function
     Private Sub BtnProcess_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnProcess.Click
         Dim loopCount As Integer
-        Dim v_Changed_Ref As String
-        Dim v_returnstring As String
-        Dim newFolder As String
-        Dim v_flag As Integer
         Dim v_unprocessedPDFs As Integer
         Dim v_processedPDFs As Integer
-        Dim v_blnRecordFound As Boolean = False
-        Dim v_resultString As String
-        Dim objDS As New System.Data.DataSet
 
-        Dim v_applicantstring As String
         Dim v_serialnumber As String
-        Dim v_areaInfo As String
 
-        v_flag = 0
         v_unprocessedPDFs = 0
         v_processedPDFs = 0
         Try
@@ -419,12 +398,12 @@ Public Class mainform
                     Dim strsql As String = "select * from archive where [serialnumber] = ? and templateid <> 'unknown' "
                     l_sqlcommand = New System.Data.OleDb.OleDbCommand(strsql, m_objConnection)
                     l_sqlcommand.CommandType = CommandType.Text
-                    l_sqlcommand.Parameters.Add(New System.Data.OleDb.OleDbParameter("@serialnumber", v_serialnumber.ToString))
+                    l_sqlcommand.Parameters.Add(New System.Data.OleDb.OleDbParameter("@serialnumber", v_serialnumber))
                     l_reader = l_sqlcommand.ExecuteReader()
                     ' This is the identifier for one application. For example, CouncilID "12" and
                     ' serial "345" give "12-999-345". ProcessBCApplication wraps it in braces for
                     ' the XML file name.
-                    Dim v_intUID As String = System.Configuration.ConfigurationSettings.AppSettings("Capture.CouncilID") & "-999" & "-" & v_serialnumber
+                    Dim v_strUID As String = System.Configuration.ConfigurationSettings.AppSettings("Capture.CouncilID") & "-999" & "-" & v_serialnumber
 
                     Do While l_reader.Read()
                         Select Case System.Configuration.ConfigurationSettings.AppSettings("Capture.Version")
@@ -436,7 +415,7 @@ Public Class mainform
                                     Dim l_funcs As New functions
 
                                     ' Any record processed successfully marks the application.
-                                    updateDb = l_funcs.ProcessApplication(l_reader("templateid"), l_reader, m_strConnection, v_intUID) Or updateDb
+                                    updateDb = l_funcs.ProcessApplication(l_reader("templateid"), l_reader, m_strConnection, v_strUID) Or updateDb
                                 End If
                             Case "1.2"
                                 Dim l_funcs As New functions
@@ -473,7 +452,7 @@ Public Class mainform
                             ' This relies on m_objSAPApplication having been built by the 1.2
                             ' branch in the reader loop above. An application without one is
                             ' neither sent nor marked. It adds to the two counters by reference.
-                            updateDb = m_objSAPApplication IsNot Nothing AndAlso ProcessBCApplication(v_serialnumber, v_intUID, v_unprocessedPDFs, v_processedPDFs)
+                            updateDb = m_objSAPApplication IsNot Nothing AndAlso ProcessBCApplication(v_serialnumber, v_strUID, v_unprocessedPDFs, v_processedPDFs)
 
                         Case "1.3"
                             If updateDb Then v_processedPDFs = v_processedPDFs + 1
@@ -486,7 +465,6 @@ Public Class mainform
                         ' A processed value of -1 is the Jet yes/no value that
                         ' BtnSubmittedApps_Click selects. 0 is the value BtnDisplay_Click selects.
                         strsql = "update archive set processed = -1, processedwhen = ? where [serialnumber] = ?"
-                        Dim objcmd As New System.Data.OleDb.OleDbCommand(strsql)
                         l_sqlcommand.Connection = m_objConnection
                         l_sqlcommand.CommandType = CommandType.Text
                         l_sqlcommand.CommandText = strsql
@@ -496,7 +474,7 @@ Public Class mainform
                         ' number.
                         l_sqlcommand.Parameters.Clear()
                         l_sqlcommand.Parameters.Add("@processedwhen", OleDb.OleDbType.Date).Value = Now
-                        l_sqlcommand.Parameters.Add(New System.Data.OleDb.OleDbParameter("@serialnumber", v_serialnumber.ToString))
+                        l_sqlcommand.Parameters.Add(New System.Data.OleDb.OleDbParameter("@serialnumber", v_serialnumber))
                         If m_objConnection.State = ConnectionState.Closed Then
                             m_objConnection.Open()
                         End If
@@ -529,7 +507,7 @@ Public Class mainform
             Me.Update()
 
         Catch exy As Exception
-            ResolutionError.detailedError(exy.Message.ToString & vbCrLf & exy.StackTrace, "Processing application", False)
+            ResolutionError.detailedError(exy.Message & vbCrLf & exy.StackTrace, "Processing application", False)
 
         Finally
             ' A reader left open by an error in the read loop is closed, and so is the connection,
@@ -548,14 +526,13 @@ Public Class mainform
     ''' Packages every archive record with the given serial number into CAB files and the
     ''' application XML, then e-mails them. Returns True only when the send succeeds.
     ''' </summary>
-    Private Function ProcessBCApplication(ByVal v_strserail As String, ByVal v_struid As String, ByRef IntNonProcessed As Integer, ByRef IntProcessed As Integer) As Boolean
+    Private Function ProcessBCApplication(ByVal v_strserial As String, ByVal v_struid As String, ByRef IntNonProcessed As Integer, ByRef IntProcessed As Integer) As Boolean
         Dim strsql As String
         Dim sqlcommand As System.Data.OleDb.OleDbCommand
         Dim reader As System.Data.OleDb.OleDbDataReader
-        Dim documentsToAdd As String
         Dim workingFolder As String
-        Dim returnval As Object
-        Dim strToAddress As String
+        Dim objSMTPEMail As Object
+        Dim strEmailErrorLocation As String
         Dim longret As Long
         Dim imageReference As String
 
@@ -569,19 +546,18 @@ Public Class mainform
         Dim strabsoluteImagereference As String
         Dim strfilename As String
 
-        Dim v_shortimagename As String
         Dim strCABFullPath As String
         strsql = "select * from archive where [serialnumber] = ?"
 
         sqlcommand = New System.Data.OleDb.OleDbCommand(strsql, m_objConnection)
         sqlcommand.CommandType = CommandType.Text
-        sqlcommand.Parameters.Add(New System.Data.OleDb.OleDbParameter("@serialnumber", v_strserail.ToString))
+        sqlcommand.Parameters.Add(New System.Data.OleDb.OleDbParameter("@serialnumber", v_strserial))
 
         reader = sqlcommand.ExecuteReader(CommandBehavior.SingleResult)
 
-        strToAddress = System.Configuration.ConfigurationSettings.AppSettings("Capture.EmailErrorLocation")
+        strEmailErrorLocation = System.Configuration.ConfigurationSettings.AppSettings("Capture.EmailErrorLocation")
         workingFolder = System.Configuration.ConfigurationSettings.AppSettings("Capture.CABARCDirectory")
-        returnval = New SMTPEMail(strToAddress, "Capture", workingFolder)
+        objSMTPEMail = New SMTPEMail(strEmailErrorLocation, "Capture", workingFolder)
 
         Do While reader.Read()
 
@@ -590,11 +566,9 @@ Public Class mainform
             imageReference = m_strFileLocation & reader("imagereference")
             strfilename = Path.GetFileName(imageReference)
 
-            ' CheckDocumentName's result is not used later in this loop.
-            v_shortimagename = SAPApplication.CheckDocumentName(strfilename)
 
-            strCABFullPath = returnval.GetCABFileFullPath(imageReference)
-            longret = returnval.CreateCABFile(strCABFullPath, imageReference)
+            strCABFullPath = objSMTPEMail.GetCABFileFullPath(imageReference)
+            longret = objSMTPEMail.CreateCABFile(strCABFullPath, imageReference)
             ' Any result other than 1 abandons the whole application. It is then neither sent nor
             ' marked processed.
             If longret <> 1 Then
@@ -603,10 +577,10 @@ Public Class mainform
                 ProcessBCApplication = False
                 Exit Function
             End If
-            documentsToAdd = m_objSAPApplication.DocumentAdd(strfilename)
+            m_objSAPApplication.DocumentAdd(strfilename)
 
             Try
-                m_objSAPApplication.DocumentDetails(strfilename, "CABFilename") = returnval.GetCABFileName(strfilename)
+                m_objSAPApplication.DocumentDetails(strfilename, "CABFilename") = objSMTPEMail.GetCABFileName(strfilename)
                 m_objSAPApplication.DocumentDetails(strfilename, "DrawingNumber") = reader("drawingnumber").ToString
                 m_objSAPApplication.DocumentDetails(strfilename, "RevisionNumber") = reader("revisionnumber").ToString
                 m_objSAPApplication.DocumentDetails(strfilename, "SheetNumber") = reader("sheetnumber").ToString
@@ -622,7 +596,7 @@ Public Class mainform
         m_objSAPApplication.XMLFileName = "{" & v_struid & "}"
         'output to xml file
 
-        v_sapfolder = System.Configuration.ConfigurationSettings.AppSettings("Capture.Storage.Location") & "\generatedoutput\" & v_strserail & "\"
+        v_sapfolder = System.Configuration.ConfigurationSettings.AppSettings("Capture.Storage.Location") & "\generatedoutput\" & v_strserial & "\"
 
         If Not Directory.Exists(v_sapfolder) Then
             Directory.CreateDirectory(v_sapfolder)
@@ -654,21 +628,12 @@ Public Class mainform
 
     Private Sub BtnSubmittedApps_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSubmittedApps.Click
         Dim i As Integer
-        Dim checkStrictly As Boolean = False
 
-        Dim suspremeAdapter As System.Data.OleDb.OleDbDataAdapter
+        Dim dataAdapter As System.Data.OleDb.OleDbDataAdapter
         Dim metaDataConn As OleDb.OleDbConnection
         Dim v_strSQL As String
         Dim objConn As System.Data.OleDb.OleDbConnection
-        Dim intx As Integer
-        Dim metadataFldName As String
-        Dim createNewReference As Boolean
-        Dim v_templateIDList As New ArrayList
-        Dim serialnumber As Integer
-        Dim returnVal As String
-        Dim applicantInfoNumber As String
-        Dim locationInfoName As String
-        Dim locationInfoNumber As String
+        Dim rowIndex As Integer
         Try
             m_isDatabaseCorrect = True
             LblNotProcessed.Visible = False
@@ -695,13 +660,12 @@ Public Class mainform
             m_strConnection = "Provider=Microsoft.Jet.OLEDB.4.0; Ole DB Services=-4;Data Source=" & txtDBlocation.Text
             m_objDataSet.Clear()
             Try
-                objConn = Nothing
                 objConn = New OleDb.OleDbConnection(m_strConnection)
                 Dim l_functions As New functions
                 l_functions.PopulateTemplateIDs(m_strConnection)
 
             Catch exp As Exception
-                ResolutionError.detailedError(exp.Message.ToString & ":" & exp.StackTrace.ToString, "Processing Display of Data in Database", False)
+                ResolutionError.detailedError(exp.Message & ":" & exp.StackTrace, "Processing Display of Data in Database", False)
             End Try
             Dim applicant1fld, applicant2fld, Location1fld, Location2fld, Location3fld, worktodofield As String
 
@@ -734,8 +698,8 @@ Public Class mainform
             v_strSQL = v_sqlParts(0) & v_sqlParts(1) & v_sqlParts(2) & v_sqlParts(3)
             m_objDataSet.Clear()
 
-            suspremeAdapter = New System.Data.OleDb.OleDbDataAdapter(v_strSQL, objConn)
-            suspremeAdapter.Fill(m_objDataSet, "ApplicationsReady")
+            dataAdapter = New System.Data.OleDb.OleDbDataAdapter(v_strSQL, objConn)
+            dataAdapter.Fill(m_objDataSet, "ApplicationsReady")
             Dim fieldaddedsuccess As Boolean = True
             Try
                 Dim checkheading As String = "Process ?"
@@ -757,13 +721,13 @@ Public Class mainform
             Dim funcs As New functions
             Dim l_common As New Common
             metaDataConn = l_common.MakeMetaDataConnection
-            For serialnumber = 1 To DataGrid1.Rows.Count - 1
+            For rowIndex = 1 To DataGrid1.Rows.Count - 1
                 If System.Configuration.ConfigurationSettings.AppSettings("Capture.Version") = "1.3" Then
 
-                    DataGrid1.Rows(serialnumber).Item(4) = funcs.getapplicantInfo(DataGrid1.Rows(serialnumber).Item(3), DataGrid1.Rows(serialnumber).Item(2), m_strConnection, metaDataConn)
-                    DataGrid1.Rows(serialnumber).Item(5) = funcs.getLocationInfo(DataGrid1.Rows(serialnumber).Item(3), DataGrid1.Rows(serialnumber).Item(2), m_strConnection, metaDataConn)
+                    DataGrid1.Rows(rowIndex).Item(4) = funcs.getapplicantInfo(DataGrid1.Rows(rowIndex).Item(3), DataGrid1.Rows(rowIndex).Item(2), m_strConnection, metaDataConn)
+                    DataGrid1.Rows(rowIndex).Item(5) = funcs.getLocationInfo(DataGrid1.Rows(rowIndex).Item(3), DataGrid1.Rows(rowIndex).Item(2), m_strConnection, metaDataConn)
                 End If
-                DataGrid1.Rows(serialnumber).Item(3) = funcs.getTemplateType(DataGrid1.Rows(serialnumber).Item(3))
+                DataGrid1.Rows(rowIndex).Item(3) = funcs.getTemplateType(DataGrid1.Rows(rowIndex).Item(3))
             Next
 
             DataGrid1.Visible = True
@@ -789,7 +753,7 @@ Public Class mainform
 
 
         Catch exy As Exception
-            ResolutionError.detailedError(exy.Message.ToString & ":" & exy.StackTrace.ToString, "Processing Display of Data in Database", False)
+            ResolutionError.detailedError(exy.Message & ":" & exy.StackTrace, "Processing Display of Data in Database", False)
 
         Finally
 
