@@ -28,12 +28,12 @@ Public Class functions
 
 
     'Variables for Planning applications
-    Private m_HouseholderApplicationID As [String] = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.HouseholderApplication")
-    Private m_ListedBuildingID As [String] = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.ListedBuilding")
-    Private m_planningapplicationID As [String] = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.PlanningApplication")
-    Private m_ldc191ID As [String] = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.Ldc191")
-    Private m_ldc192ID As [String] = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.Ldc192")
-    Private m_WoodlandApplicationID As [String] = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.WoodlandApplication")
+    Private m_HouseholderApplicationID As String = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.HouseholderApplication")
+    Private m_ListedBuildingID As String = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.ListedBuilding")
+    Private m_planningapplicationID As String = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.PlanningApplication")
+    Private m_ldc191ID As String = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.Ldc191")
+    Private m_ldc192ID As String = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.Ldc192")
+    Private m_WoodlandApplicationID As String = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.WoodlandApplication")
     Private m_AdvertisementConsentID As Object = ConfigurationSettings.AppSettings("Capture.Barcode.Planning.AdvertisementConsent")
     Private m_objResolutionXMLDoc As New XmlDocument
     Private m_datagateXMLDoc As New XmlDocument
@@ -139,13 +139,13 @@ Public Class functions
     ''' <summary>
     '''   Subroutine to get the location (street, town and postcode) for the given application
     ''' </summary>
-    Public Function getLocationInfo(ByRef r_templateID As String, ByRef r_serialnumber As String, ByRef r_objconn As String, ByRef r_dbconn As System.Data.OleDb.OleDbConnection)
+    Public Function getLocationInfo(ByRef r_templateID As String, ByRef r_serialnumber As String, ByRef r_connstring As String, ByRef r_dbconn As System.Data.OleDb.OleDbConnection)
         Dim l_dbstreet As String
         Dim l_dbtown As String
         Dim l_dbpostcode As String
         ' Declared As Object, so Open, close and dispose are late bound and need Option Strict
         ' Off.
-        Dim m_sqlconn As Object = New System.Data.OleDb.OleDbConnection(r_objconn)
+        Dim m_sqlconn As Object = New System.Data.OleDb.OleDbConnection(r_connstring)
         Try
 
             l_dbstreet = m_CaptureCommon.GetFldnameGivenXMLInfo(ConfigurationSettings.AppSettings("Capture.XMLData.Location1.ElementName"), ConfigurationSettings.AppSettings("Capture.XMLData.Location1.ElementParentage"), r_templateID, r_dbconn)
@@ -235,7 +235,6 @@ Public Class functions
     ''' <param name="v_dbfield">field name</param>
     ''' <param name="v_templateID">templateID</param>
     Private Function populateTemplateID(ByVal v_dbfield As String, ByVal v_templateID As String)
-        Dim m_Dataset As New DataSet
 
         Try
             Dim l_query As String
@@ -272,8 +271,7 @@ Public Class functions
         cmd.CommandType = CommandType.Text
         cmd.Parameters.AddWithValue("?", If(r_serialnumber, ""))
         m_objConnection.Open()
-        Dim reader As OleDbDataReader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
-        Return reader
+        Return cmd.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
     ''' <summary>
@@ -420,14 +418,13 @@ Public Class functions
 
 
                 'Create CAB File
-                Dim l_CABReturnCode As Long = objSMTPMail.CreateCABFile(l_CABSubPath, l_pathString)
+                objSMTPMail.CreateCABFile(l_CABSubPath, l_pathString)
 
                 'populate Datagate XML
                 m_datagateXMLDoc.Load(l_dataSpaceSchema)
                 m_strToAddress = m_CaptureCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "SendToEmailAddress")
 
                 'Populate Datagate wrapper fields
-                Dim l_fileversion As String = m_CaptureCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "id_appform")
                 m_CaptureCommon.populateWrapperFields(m_datagateXMLDoc, l_xmlfilename, r_objdatareader, r_strUID, m_CaptureCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "NameOFForm"), m_CaptureCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "id_appform"))
 
                 ' Rows of this serial number with the master template ID are the form pages; the
@@ -484,11 +481,11 @@ Public Class functions
                 Dim l_CABquery As String = "select * from archive where [serialnumber] = ? "
                 l_envelopeconnection.ConnectionString = r_connstring
                 l_envelopeconnection.Open()
-                Dim l_CABadapter As New OleDbCommand(l_CABquery, l_envelopeconnection)
-                l_CABadapter.CommandType = CommandType.Text
-                l_CABadapter.Parameters.AddWithValue("?", r_objdatareader.Item("serialnumber").ToString)
+                Dim l_CABcommand As New OleDbCommand(l_CABquery, l_envelopeconnection)
+                l_CABcommand.CommandType = CommandType.Text
+                l_CABcommand.Parameters.AddWithValue("?", r_objdatareader.Item("serialnumber").ToString)
 
-                Dim l_archiveCABDR As OleDbDataReader = l_CABadapter.ExecuteReader()
+                Dim l_archiveCABDR As OleDbDataReader = l_CABcommand.ExecuteReader()
                 While l_archiveCABDR.Read()
                     ' The value is added as returned, so a NULL cabfilename enters the list as
                     ' DBNull.
@@ -507,7 +504,7 @@ Public Class functions
                 ' The subject is the UID in braces, e.g. UID 42 gives "{42}", and the body is
                 ' empty. The recipient is the form's SendToEmailAddress looked up above.
                 ' A package that was not sent is not reported as processed.
-                If m_CaptureCommon.send(l_TobeSentTo, l_fromAddress, "{" + r_strUID.ToString + "}", "", l_smtpserver, l_CABDetails) <> Resolution.Common.SMTPEMail.ClassResult.OK Then Return False
+                If m_CaptureCommon.send(l_TobeSentTo, l_fromAddress, "{" + r_strUID + "}", "", l_smtpserver, l_CABDetails) <> Resolution.Common.SMTPEMail.ClassResult.OK Then Return False
 
 
             End If

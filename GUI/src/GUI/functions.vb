@@ -37,17 +37,15 @@ Public Class functions
     Public Function ProcessApplication(ByVal r_templateID As String, ByVal r_objdatareader As System.Data.OleDb.OleDbDataReader, ByRef r_connstring As String, ByRef r_strUID As String) As Boolean
         ' The result is ApplicationSubmission's. A failure is traced with the UID before returning
         ' False.
-        Dim Application As Boolean
-        Application = ApplicationSubmission(r_objdatareader, r_connstring, r_strUID)
-        If Application = True Then
+        If ApplicationSubmission(r_objdatareader, r_connstring, r_strUID) = True Then
             Return True
         Else
             Tracer.Trace("Failed to Process application for UID = " & r_strUID, True, "Application submission")
             Return False
         End If
     End Function
-    Public Sub UpdateSASField(ByVal v_struid As String, ByVal v_ConnectionString As String)
-        Dim strSQLCmd, strSASConnectionString As String
+    Public Sub UpdateSASField(ByVal v_strserialnumber As String, ByVal v_ConnectionString As String)
+        Dim strSQLCmd As String
         Dim objcomm As OleDb.OleDbCommand
         Dim objsasconnection As OleDb.OleDbConnection
         Try
@@ -62,7 +60,7 @@ Public Class functions
             objcomm.Connection = objsasconnection
             objcomm.CommandType = CommandType.Text
             objcomm.Parameters.AddWithValue("@sastoprocess", Now)
-            objcomm.Parameters.AddWithValue("@serialnumber", v_struid.ToString)
+            objcomm.Parameters.AddWithValue("@serialnumber", v_strserialnumber)
             ' Zero affected rows, meaning no record with this serial number, shows a message box.
             ' Exceptions are only traced and are not rethrown.
             If (objcomm.ExecuteNonQuery = 0) Then
@@ -168,9 +166,9 @@ Public Class functions
     End Function
 
 
-    Public Function getLocationInfo(ByRef r_templateID As String, ByRef r_serialnumber As String, ByRef r_objconn As String, ByRef r_dbconn As OleDb.OleDbConnection)
+    Public Function getLocationInfo(ByRef r_templateID As String, ByRef r_serialnumber As String, ByRef r_connstring As String, ByRef r_dbconn As OleDb.OleDbConnection)
         ' objconn is typed as Object, so Open, close and dispose are resolved at run time.
-        Dim objconn As Object = New OleDb.OleDbConnection(r_objconn)
+        Dim objconn As Object = New OleDb.OleDbConnection(r_connstring)
         Try
             Dim Location1, Location2, Location3 As String, strsqlCommand As String
             Dim StrLocation As String
@@ -241,8 +239,6 @@ Public Class functions
     ''' keeps the ID from the first call in PopulateTemplateIDs.
     ''' </summary>
     Private Sub populateTemplateID(ByVal v_dbfield As String, ByVal v_templateID As String)
-        Dim dtsRecords As New DataSet()
-        Dim strsqlCommand As String
         Dim strSQLCmd As String
         Dim objcmd As System.Data.OleDb.OleDbCommand
         Try
@@ -271,15 +267,13 @@ Public Class functions
     ''' needs it; closing the reader closes it.
     ''' </summary>
     Private Function GetAllArchiveRecords(ByRef r_serialnumber As String, ByRef r_connstring As String) As OleDb.OleDbDataReader
-        Dim m_appStatsDataReader As OleDb.OleDbDataReader
         Dim StrComm As String = "select * from archive where serialnumber = ?"
         m_objConnection = New OleDb.OleDbConnection(r_connstring)
         Dim objcmd As New OleDb.OleDbCommand(StrComm, m_objConnection)
         objcmd.CommandType = CommandType.Text
         objcmd.Parameters.AddWithValue("@serialnumber", r_serialnumber)
         m_objConnection.Open()
-        m_appStatsDataReader = objcmd.ExecuteReader(CommandBehavior.CloseConnection)
-        Return m_appStatsDataReader
+        Return objcmd.ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
     ''' <summary>
@@ -316,12 +310,12 @@ Public Class functions
 
             ' serialnumber groups every archive row of one submission: the form pages and the
             ' supporting files.
-            Dim struid As String = CType(r_objdatareader.Item("serialnumber"), String)
+            Dim strserialnumber As String = CType(r_objdatareader.Item("serialnumber"), String)
             cnntemp.ConnectionString = r_connstring
             ' cnntemp stays open for the two selects and the two inserts below.
             cnntemp.Open()
 
-            objtemplateDataReader = GetAllArchiveRecords(struid, r_connstring)
+            objtemplateDataReader = GetAllArchiveRecords(strserialnumber, r_connstring)
 
             Dim templateID As Object = m_CaptureCommon.GetmasterTemplateID(CType(r_objdatareader.Item("templateid"), Integer))
             Dim strtempName As String = m_CaptureCommon.GetApplicationFormInfo(CType(r_objdatareader.Item("templateid"), String), "XMLDocumentTemplate")
@@ -351,7 +345,7 @@ Public Class functions
             End While
 
             ' This runs whether or not a form row was found.
-            m_CaptureCommon.PopulateNonTemplateInformation(m_objResolutionXMLDoc, struid)
+            m_CaptureCommon.PopulateNonTemplateInformation(m_objResolutionXMLDoc, strserialnumber)
 
             ' If no form row matched, or the generic items could not be populated, no files are
             ' written, no rows are inserted and the function returns False.
@@ -360,10 +354,10 @@ Public Class functions
                 ' These settings hold archive column names. They are used both to read drawing
                 ' details and as the column list in the inserts below, so each must name an
                 ' existing archive column.
-                Dim drawingnumberField As String = ConfigurationManager.AppSettings("Capture.Drawing.Description")
-                Dim drawingdescription As String = ConfigurationManager.AppSettings("Capture.Drawing.DrawingNumber")
+                Dim drawingdescriptionField As String = ConfigurationManager.AppSettings("Capture.Drawing.Description")
+                Dim drawingnumberField As String = ConfigurationManager.AppSettings("Capture.Drawing.DrawingNumber")
                 Dim revisionnumberField As String = ConfigurationManager.AppSettings("Capture.Drawing.Revisionnumber")
-                Dim shetnumberField As String = ConfigurationManager.AppSettings("Capture.Drawing.SheetNumber")
+                Dim sheetnumberField As String = ConfigurationManager.AppSettings("Capture.Drawing.SheetNumber")
                 Dim storageLocation As String = ConfigurationManager.AppSettings("Capture.Storage.Location")
 
 
@@ -378,15 +372,15 @@ Public Class functions
                 End If
 
 
-                Dim storagelocation1 As String = storageLocation + "\GeneratedOutput\" + r_objdatareader.Item("serialnumber") + "\"
+                Dim outputFolder As String = storageLocation + "\GeneratedOutput\" + r_objdatareader.Item("serialnumber") + "\"
 
-                Dim strXMLSavelocation As String = IO.Path.Combine(storagelocation1, strXMLfile)
+                Dim strXMLSavelocation As String = IO.Path.Combine(outputFolder, strXMLfile)
 
 
                 ' CreateDirectory also creates any missing parent folders, such as
                 ' GeneratedOutput.
-                If Not System.IO.Directory.Exists(storagelocation1) Then
-                    System.IO.Directory.CreateDirectory(storagelocation1)
+                If Not System.IO.Directory.Exists(outputFolder) Then
+                    System.IO.Directory.CreateDirectory(outputFolder)
                 End If
 
                 m_objResolutionXMLDoc.Save(strXMLSavelocation)
@@ -431,21 +425,21 @@ Public Class functions
                 Dim filedesc As String
                 Dim drawingnumber As String
                 Dim revisionnumber As String
-                Dim shetnumber As String
+                Dim sheetnumber As String
 
                 While (objtempdatareader.Read())
                     'Work out the filedescription and drawing numbers.....
 
-                    filedesc = m_CaptureCommon.GetFileDescription(objtempdatareader, drawingnumberField)
+                    filedesc = m_CaptureCommon.GetFileDescription(objtempdatareader, drawingdescriptionField)
 
                     ' These defaults are the same values that the inserts below write into the
                     ' drawing columns: '1', 'a' and '1'.
-                    drawingnumber = m_CaptureCommon.GetField(objtempdatareader, drawingdescription, "1")
+                    drawingnumber = m_CaptureCommon.GetField(objtempdatareader, drawingnumberField, "1")
                     revisionnumber = m_CaptureCommon.GetField(objtempdatareader, revisionnumberField, "a")
-                    shetnumber = m_CaptureCommon.GetField(objtempdatareader, shetnumberField, "1")
+                    sheetnumber = m_CaptureCommon.GetField(objtempdatareader, sheetnumberField, "1")
 
 
-                    m_CaptureCommon.addfileAttachmentLeaves(m_datagateXMLDoc, objtempdatareader.Item("filename").ToString, filedesc, objtempdatareader.Item("cabfilename").ToString, strNameofForm, drawingnumber, shetnumber, revisionnumber)
+                    m_CaptureCommon.addfileAttachmentLeaves(m_datagateXMLDoc, objtempdatareader.Item("filename").ToString, filedesc, objtempdatareader.Item("cabfilename").ToString, strNameofForm, drawingnumber, sheetnumber, revisionnumber)
 
                 End While
 
@@ -465,10 +459,10 @@ Public Class functions
 
 
                 strMyCommand = "insert into archive(created,imagereference,filename,Serialnumber,is_supportinginfo,templateid,processed,sas_status,"
+                strMyCommand = strMyCommand & drawingdescriptionField & ","
                 strMyCommand = strMyCommand & drawingnumberField & ","
-                strMyCommand = strMyCommand & drawingdescription & ","
                 strMyCommand = strMyCommand & revisionnumberField & ","
-                strMyCommand = strMyCommand & shetnumberField
+                strMyCommand = strMyCommand & sheetnumberField
                 strMyCommand = strMyCommand & ") values ("
                 ' The created date is the first parameter.
                 strMyCommand = strMyCommand & "?,"
@@ -485,28 +479,28 @@ Public Class functions
                 strMyCommand = strMyCommand & "'1'"
                 strMyCommand = strMyCommand & ")"
 
-                Dim strobjcommand As New OleDb.OleDbCommand(strMyCommand, cnntemp)
-                strobjcommand.CommandType = CommandType.Text
+                Dim objinsertcommand As New OleDb.OleDbCommand(strMyCommand, cnntemp)
+                objinsertcommand.CommandType = CommandType.Text
                 ' OleDb binds ? placeholders by position, not by name, so these must be added in
                 ' the order created, imagereference, filename, serialnumber. Both path parameters
                 ' carry the same full path of the saved file.
-                strobjcommand.Parameters.AddWithValue("@created", Now)
-                strobjcommand.Parameters.AddWithValue("@imagereference", strXMLSavelocation)
-                strobjcommand.Parameters.AddWithValue("@filename", strXMLSavelocation)
-                strobjcommand.Parameters.AddWithValue("@serialnumber", r_objdatareader.Item("serialnumber").ToString)
+                objinsertcommand.Parameters.AddWithValue("@created", Now)
+                objinsertcommand.Parameters.AddWithValue("@imagereference", strXMLSavelocation)
+                objinsertcommand.Parameters.AddWithValue("@filename", strXMLSavelocation)
+                objinsertcommand.Parameters.AddWithValue("@serialnumber", r_objdatareader.Item("serialnumber").ToString)
                 ' Each successful run inserts two more archive rows. Nothing here checks for rows
                 ' left by an earlier run for the same serialnumber.
-                Dim recordsinsert As Integer = strobjcommand.ExecuteNonQuery
+                Dim recordsinsert As Integer = objinsertcommand.ExecuteNonQuery
                 Tracer.Trace("Inserted " & recordsinsert & " record into database (FullplanningXML)", True)
 
                 'Insert the records for the deal with later.
 
 
                 strMyCommand = "insert into archive(created,imagereference,filename,Serialnumber,is_supportinginfo,templateid,processed,sas_status,"
+                strMyCommand = strMyCommand & drawingdescriptionField & ","
                 strMyCommand = strMyCommand & drawingnumberField & ","
-                strMyCommand = strMyCommand & drawingdescription & ","
                 strMyCommand = strMyCommand & revisionnumberField & ","
-                strMyCommand = strMyCommand & shetnumberField
+                strMyCommand = strMyCommand & sheetnumberField
                 strMyCommand = strMyCommand & ") values ("
                 strMyCommand = strMyCommand & "?,"
                 strMyCommand = strMyCommand & "?,"
@@ -522,13 +516,13 @@ Public Class functions
                 strMyCommand = strMyCommand & "'1'"
                 strMyCommand = strMyCommand & ")"
 
-                strobjcommand = New OleDb.OleDbCommand(strMyCommand, cnntemp)
-                strobjcommand.CommandType = CommandType.Text
-                strobjcommand.Parameters.AddWithValue("@created", Now)
-                strobjcommand.Parameters.AddWithValue("@imagereference", strFileName)
-                strobjcommand.Parameters.AddWithValue("@filename", strFileName)
-                strobjcommand.Parameters.AddWithValue("@serialnumber", r_objdatareader.Item("serialnumber").ToString)
-                recordsinsert = strobjcommand.ExecuteNonQuery
+                objinsertcommand = New OleDb.OleDbCommand(strMyCommand, cnntemp)
+                objinsertcommand.CommandType = CommandType.Text
+                objinsertcommand.Parameters.AddWithValue("@created", Now)
+                objinsertcommand.Parameters.AddWithValue("@imagereference", strFileName)
+                objinsertcommand.Parameters.AddWithValue("@filename", strFileName)
+                objinsertcommand.Parameters.AddWithValue("@serialnumber", r_objdatareader.Item("serialnumber").ToString)
+                recordsinsert = objinsertcommand.ExecuteNonQuery
                 Tracer.Trace("Inserted " & recordsinsert & " record into database (Planning.XML)", True)
             End If
 
@@ -552,11 +546,11 @@ Public Class functions
     Public Function ReplacementDoorsAndWindowsSubmission(ByRef r_objdatareader As OleDb.OleDbDataReader) As SAPApplication
         Try
             Dim strSchemaName As String = "SAPReplacementDoorsAndWindows1_0.xsd"
-            'Return the Local Authority scheme
-            Dim LocalAuthorityScheme As String = IO.Path.Combine((Application.StartupPath & "\schema\"), strSchemaName)
+            'Return the Local Authority schema
+            Dim LocalAuthoritySchema As String = IO.Path.Combine((Application.StartupPath & "\schema\"), strSchemaName)
 
             'Instantiate Object with Local Authority schema
-            m_objSAPApplication = New SAPApplication(Application.StartupPath, LocalAuthorityScheme, "Details", "Document")
+            m_objSAPApplication = New SAPApplication(Application.StartupPath, LocalAuthoritySchema, "Details", "Document")
             m_objSAPApplication.XML = strSchemaName
 
             m_strToAddress = ConfigurationManager.AppSettings("Capture.sendToEmail.DoorsAndWindows")
@@ -617,11 +611,11 @@ Public Class functions
     Public Function RegularisationCertificateSubmission(ByRef r_objdatareader As OleDb.OleDbDataReader) As SAPApplication
         Try
             Dim strSchemaName As String = "SAPRegularisationCertificate1_0.xsd"
-            'Return the Local Authority scheme
-            Dim LocalAuthorityScheme As String = IO.Path.Combine((Application.StartupPath & "\schema\"), strSchemaName)
+            'Return the Local Authority schema
+            Dim LocalAuthoritySchema As String = IO.Path.Combine((Application.StartupPath & "\schema\"), strSchemaName)
 
             'Instantiate Object with Local Authority schema
-            m_objSAPApplication = New SAPApplication(Application.StartupPath, LocalAuthorityScheme, "Details", "Document")
+            m_objSAPApplication = New SAPApplication(Application.StartupPath, LocalAuthoritySchema, "Details", "Document")
             m_objSAPApplication.XML = strSchemaName
             m_strToAddress = ConfigurationManager.AppSettings("Capture.sendToEmail.RegularisationCerts")
 
@@ -684,11 +678,11 @@ Public Class functions
     Public Function BuildingNoticeSubmission(ByRef r_objdatareader As OleDb.OleDbDataReader) As SAPApplication
         Try
             Dim strSchemaName As String = "SAPBuildingNotice1_0.xsd"
-            'Return the Local Authority scheme
-            Dim LocalAuthorityScheme As String = IO.Path.Combine((Application.StartupPath & "\schema\"), strSchemaName)
+            'Return the Local Authority schema
+            Dim LocalAuthoritySchema As String = IO.Path.Combine((Application.StartupPath & "\schema\"), strSchemaName)
 
             'Instantiate Object with Local Authority schema
-            m_objSAPApplication = New SAPApplication(Application.StartupPath, LocalAuthorityScheme, "Details", "Document")
+            m_objSAPApplication = New SAPApplication(Application.StartupPath, LocalAuthoritySchema, "Details", "Document")
             m_objSAPApplication.XML = strSchemaName
             m_strToAddress = ConfigurationManager.AppSettings("Capture.sendToEmail.BuildingNotice")
 
@@ -747,11 +741,11 @@ Public Class functions
         Try
 
             Dim strSchemaName As String = "SAPFullPlansSubmission1_0.xsd"
-            'Return the Local Authority scheme
-            Dim LocalAuthorityScheme As String = IO.Path.Combine((Application.StartupPath & "\schema\"), strSchemaName)
+            'Return the Local Authority schema
+            Dim LocalAuthoritySchema As String = IO.Path.Combine((Application.StartupPath & "\schema\"), strSchemaName)
 
             'Instantiate Object with Local Authority schema
-            m_objSAPApplication = New SAPApplication(Application.StartupPath, LocalAuthorityScheme, "Details", "Document")
+            m_objSAPApplication = New SAPApplication(Application.StartupPath, LocalAuthoritySchema, "Details", "Document")
             m_objSAPApplication.XML = strSchemaName
             m_strToAddress = ConfigurationManager.AppSettings("Capture.sendToEmail.FullPlans")
 
