@@ -178,10 +178,10 @@ Public Class Common
     Public Shared Function addDetailsPlanning(ByRef r_objResolutionXMLDoc As System.Xml.XmlDocument, ByVal v_field As String, ByRef r_objDataReader As System.Data.OleDb.OleDbDataReader, ByVal v_XMLElementname As String, ByVal v_parentage As String)
         Try
 
-            ' l_parent is declared as Object, so .length and the indexing below are late-bound.
+            ' l_ancestorNames is declared as Object, so .length and the indexing below are late-bound.
             ' Example: "Applicant|Proposal" means the direct parent must be Applicant and the
             ' grandparent Proposal.
-            Dim l_parent As Object = v_parentage.Split("|")
+            Dim l_ancestorNames As Object = v_parentage.Split("|")
 
             Dim intCount As Integer
             Dim xIndex As Integer
@@ -203,9 +203,9 @@ Public Class Common
                 ' Segments are checked from the nearest ancestor outward, ignoring case. An empty
                 ' segment, such as one left by a trailing pipe, is skipped without moving up a
                 ' level.
-                For xIndex = 0 To l_parent.length - 1
-                    If l_parent(xIndex) <> "" Then
-                        If UCase(l_parentnode.Name.ToString) = UCase(l_parent(xIndex)) Then
+                For xIndex = 0 To l_ancestorNames.length - 1
+                    If l_ancestorNames(xIndex) <> "" Then
+                        If UCase(l_parentnode.Name) = UCase(l_ancestorNames(xIndex)) Then
                             l_parentnode = l_parentnode.ParentNode
                         Else
                             l_blnFound = False
@@ -246,10 +246,10 @@ Public Class Common
             For intCount = 0 To l_listnodes.Count - 1
                 ' The overloads with two or more ancestor names compare case-sensitively. Only the
                 ' one-parent overload ignores case.
-                If l_listnodes.Item(intCount).ParentNode.Name.ToString = r_parentName Then
-                    If l_listnodes.Item(intCount).ParentNode.ParentNode.Name.ToString = r_grandParentName Then
-                        If l_listnodes.Item(intCount).ParentNode.ParentNode.ParentNode.Name.ToString = r_GreatGrandParentName Then
-                            If l_listnodes.Item(intCount).ParentNode.ParentNode.ParentNode.ParentNode.Name.ToString = r_GreatGreatGrandParentName Then
+                If l_listnodes.Item(intCount).ParentNode.Name = r_parentName Then
+                    If l_listnodes.Item(intCount).ParentNode.ParentNode.Name = r_grandParentName Then
+                        If l_listnodes.Item(intCount).ParentNode.ParentNode.ParentNode.Name = r_GreatGrandParentName Then
+                            If l_listnodes.Item(intCount).ParentNode.ParentNode.ParentNode.ParentNode.Name = r_GreatGreatGrandParentName Then
 
 
                                 l_node = l_listnodes.Item(intCount)
@@ -273,9 +273,9 @@ Public Class Common
             Dim l_listnodes As System.Xml.XmlNodeList
             l_listnodes = r_objResolutionXMLDoc.GetElementsByTagName(r_elementname)
             For intCount = 0 To l_listnodes.Count - 1
-                If l_listnodes.Item(intCount).ParentNode.Name.ToString = r_parentName Then
-                    If l_listnodes.Item(intCount).ParentNode.ParentNode.Name.ToString = r_grandParentName Then
-                        If l_listnodes.Item(intCount).ParentNode.ParentNode.ParentNode.Name.ToString = r_GreatGrandParentName Then
+                If l_listnodes.Item(intCount).ParentNode.Name = r_parentName Then
+                    If l_listnodes.Item(intCount).ParentNode.ParentNode.Name = r_grandParentName Then
+                        If l_listnodes.Item(intCount).ParentNode.ParentNode.ParentNode.Name = r_GreatGrandParentName Then
 
 
                             l_node = l_listnodes.Item(intCount)
@@ -298,8 +298,8 @@ Public Class Common
             Dim l_listnodes As System.Xml.XmlNodeList
             l_listnodes = r_objResolutionXMLDoc.GetElementsByTagName(r_elementname)
             For intCount = 0 To l_listnodes.Count - 1
-                If l_listnodes.Item(intCount).ParentNode.Name.ToString = r_parentName Then
-                    If l_listnodes.Item(intCount).ParentNode.ParentNode.Name.ToString = r_grandParentName Then
+                If l_listnodes.Item(intCount).ParentNode.Name = r_parentName Then
+                    If l_listnodes.Item(intCount).ParentNode.ParentNode.Name = r_grandParentName Then
                         l_node = l_listnodes.Item(intCount)
                         l_node.InnerText = v_valuetoInsert.ToString
 
@@ -323,7 +323,7 @@ Public Class Common
             Dim l_listnodes As System.Xml.XmlNodeList
             l_listnodes = r_objResolutionXMLDoc.GetElementsByTagName(r_elementname)
             For intCount = 0 To l_listnodes.Count - 1
-                If UCase(l_listnodes.Item(intCount).ParentNode.Name.ToString) = UCase(r_parentName) Then
+                If UCase(l_listnodes.Item(intCount).ParentNode.Name) = UCase(r_parentName) Then
                     l_node = l_listnodes.Item(intCount)
                     l_node.InnerText = v_valuetoInsert.ToString
                 End If
@@ -362,13 +362,13 @@ Public Class Common
             ' another command while the data reader on l_dbconn is still open.
             l_dbUpdateconn.ConnectionString = r_ConnString
             Dim l_strsql As String
-            Dim l_strSerial As String
+            Dim l_strCheckDocName As String
 
             Dim l_strfiledescription As String
             Dim l_strcheckfilename As String
             Dim l_strCabfilename As String
             Dim l_lngresult As Long
-            Dim l_objsapapplication As System.Object
+            Dim l_objsmtpemail As System.Object
             Dim l_objcommon As Common
             Dim l_node As System.Xml.XmlNode
 
@@ -380,25 +380,23 @@ Public Class Common
 
 
             l_dbdatareader = l_dbcmd.ExecuteReader()
-            Dim l_serialemailerrorlocation As String = System.Configuration.ConfigurationSettings.AppSettings("Capture.EmailErrorLocation")
+            Dim l_emailerrorlocation As String = System.Configuration.ConfigurationSettings.AppSettings("Capture.EmailErrorLocation")
             Dim l_CAbdirectory As String = System.Configuration.ConfigurationSettings.AppSettings("Capture.CABARCDirectory")
 
 
-            l_objsapapplication = New Resolution.Common.SMTPEMail(l_serialemailerrorlocation, "Capture", l_CAbdirectory)
-            Dim l_temp As String
+            l_objsmtpemail = New Resolution.Common.SMTPEMail(l_emailerrorlocation, "Capture", l_CAbdirectory)
             While l_dbdatareader.Read
                 ' The FileLocation setting is joined directly to the image reference, so it must
                 ' end with a path separator.
                 l_strcheckfilename = System.Configuration.ConfigurationSettings.AppSettings("Capture.FileLocation") & l_dbdatareader("imagereference")
                 l_strfiledescription = l_dbdatareader("mem01").ToString
 
-                l_temp = System.IO.Path.GetFileName(l_strcheckfilename)
-                l_strSerial = Resolution.SAP.Packager.SAPApplication.CheckDocumentName(l_temp)
-                l_strCabfilename = l_objsapapplication.GetCABFileFullPath(l_strcheckfilename)
+                l_strCheckDocName = Resolution.SAP.Packager.SAPApplication.CheckDocumentName(System.IO.Path.GetFileName(l_strcheckfilename))
+                l_strCabfilename = l_objsmtpemail.GetCABFileFullPath(l_strcheckfilename)
 
                 ' An empty path ends the whole method with False. Rows after it are not processed.
                 If l_strcheckfilename <> "" Then
-                    l_lngresult = l_objsapapplication.CreateCABFile(l_strCabfilename, l_strcheckfilename)
+                    l_lngresult = l_objsmtpemail.CreateCABFile(l_strCabfilename, l_strcheckfilename)
                     ' CreateCABFile reports success as 1. Any other result stops processing of the
                     ' remaining rows, but updates already committed for earlier rows stay in the
                     ' archive.
@@ -458,7 +456,7 @@ Public Class Common
                     l_dbUpdateconn.Close()
                     l_objcommon = New Common
 
-                    l_objcommon.addfileAttachmentLeavesPP(v_objXMLdocument, l_strSerial, l_strfiledescription, l_strCabfilename, v_apptype)
+                    l_objcommon.addfileAttachmentLeavesPP(v_objXMLdocument, l_strCheckDocName, l_strfiledescription, l_strCabfilename, v_apptype)
 
                 End If
 
@@ -522,10 +520,8 @@ Public Class Common
         Try
 
             Dim l_nodelist As System.Xml.XmlNodeList
-            Dim l_newnode As System.Xml.XmlNode
             l_nodelist = r_node.SelectNodes(v_nodename)
-            l_newnode = l_nodelist.Item(0)
-            l_newnode.InnerText = v_nodevalue
+            l_nodelist.Item(0).InnerText = v_nodevalue
         Catch ex As Exception
 
 
@@ -541,14 +537,12 @@ Public Class Common
         Try
 
             Dim l_nodelist As System.Xml.XmlNodeList
-            Dim l_newnode As System.Xml.XmlNode
             Dim l_int As Integer
             l_nodelist = r_node.ChildNodes
             For l_int = 0 To l_nodelist.Count
 
                 If UCase(l_nodelist.Item(l_int).Name) = UCase(v_nodename) Then
-                    l_newnode = l_nodelist.Item(l_int)
-                    l_newnode.InnerText = v_nodevalue
+                    l_nodelist.Item(l_int).InnerText = v_nodevalue
                     Exit Function
 
                 End If
@@ -582,14 +576,14 @@ Public Class Common
         Try
 
             Dim l_node As System.Xml.XmlNode
-            Dim l_newnode As System.Xml.XmlNode
+            Dim l_templatenode As System.Xml.XmlNode
             Dim parentnode As System.Xml.XmlNode
 
             parentnode = v_objXMLdocument.GetElementsByTagName("FileAttachments").Item(0)
-            l_newnode = v_objXMLdocument.GetElementsByTagName("FileAttachment").Item(0)
+            l_templatenode = v_objXMLdocument.GetElementsByTagName("FileAttachment").Item(0)
             ' A deep clone keeps the template entry's child leaves for the setters below to fill.
             ' Any leaf not set below keeps the value copied from the first FileAttachment.
-            l_node = l_newnode.CloneNode(True)
+            l_node = l_templatenode.CloneNode(True)
 
             parentnode.AppendChild(l_node)
 
@@ -617,12 +611,12 @@ Public Class Common
         Try
 
             Dim l_node As System.Xml.XmlNode
-            Dim l_newnode As System.Xml.XmlNode
+            Dim l_templatenode As System.Xml.XmlNode
             Dim parentnode As System.Xml.XmlNode
 
             parentnode = v_objXMLdocument.GetElementsByTagName("FileAttachments").Item(0)
-            l_newnode = v_objXMLdocument.GetElementsByTagName("FileAttachment").Item(0)
-            l_node = l_newnode.CloneNode(True)
+            l_templatenode = v_objXMLdocument.GetElementsByTagName("FileAttachment").Item(0)
+            l_node = l_templatenode.CloneNode(True)
             parentnode.AppendChild(l_node)
 
 
@@ -740,7 +734,7 @@ Public Class Common
             Dim l_strsql As String
             Dim l_dbcmd As System.Data.OleDb.OleDbCommand
             Dim l_dbdatareader As System.Data.OleDb.OleDbDataReader
-            Dim l_start As String
+            Dim l_value As String
             ' A column name cannot be a parameter, so r_fieldname is placed into the SQL text as
             ' given and must name a column of applicationforms.
             l_strsql = "select " & r_fieldname & " from applicationforms where id_appform = (select id_appform from appformpages where templateid=?)"
@@ -749,10 +743,10 @@ Public Class Common
             l_dbcmd.Parameters.Add(New System.Data.OleDb.OleDbParameter("@templateid", r_templateID & ""))
             l_dbdatareader = l_dbcmd.ExecuteReader
             l_dbdatareader.Read()
-            l_start = l_dbdatareader(0)
+            l_value = l_dbdatareader(0)
 
             l_dbconn.Close()
-            Return l_start
+            Return l_value
 
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Getting application form information", False)
@@ -815,31 +809,31 @@ Public Class Common
             For intCount = 0 To l_strtemplates.length - 1
                 l_strTemplate = l_strtemplates(intCount)
                 l_strsql = "select serialnumber,recordid from archive where consolidated = 0 and templateid = ?"
-                l_datareader = getArchiveDataSet(l_strsql, m_strconnection, l_strTemplate.ToString)
+                l_datareader = getArchiveDataSet(l_strsql, m_strconnection, l_strTemplate)
                 Do While l_datareader.Read
                     l_strsql = "select * from archive where serialnumber = ? and templateid <> ?"
-                    l_detailsdatareader = getArchiveDataSet(l_strsql, m_strconnection, l_datareader("serialnumber").ToString, l_strTemplate.ToString)
+                    l_detailsdatareader = getArchiveDataSet(l_strsql, m_strconnection, l_datareader("serialnumber").ToString, l_strTemplate)
                     Do While l_detailsdatareader.Read
                         l_strsql = "select * from archive where recordid = ?"
                         l_serialDataReader = getArchiveDataSet(l_strsql, m_strconnection, l_detailsdatareader("recordid"))
                         l_serialDataReader.Read()
-                        Dim intident As Integer
+                        Dim intFieldIndex As Integer
                         Dim l_strFieldname As String
-                        For intident = 0 To l_serialDataReader.FieldCount - 1
-                            l_strFieldname = l_serialDataReader.GetName(intident)
+                        For intFieldIndex = 0 To l_serialDataReader.FieldCount - 1
+                            l_strFieldname = l_serialDataReader.GetName(intFieldIndex)
                             Dim l_blncheck As Boolean
                             If checkfieldname(l_strFieldname) Then
 
-                                If Not IsDBNull(l_serialDataReader(intident)) Then
+                                If Not IsDBNull(l_serialDataReader(intFieldIndex)) Then
                                     l_blncheck = True
                                     ' Null fields and NUM fields holding 0 are treated as unset
                                     ' and skipped.
-                                    If (UCase(Left(l_strFieldname, 3)) = "NUM") AndAlso (l_serialDataReader(intident) = 0) Then
+                                    If (UCase(Left(l_strFieldname, 3)) = "NUM") AndAlso (l_serialDataReader(intFieldIndex) = 0) Then
                                         l_blncheck = False
                                     End If
                                     If l_blncheck = True Then
                                         l_strsql = "update archive set " & l_strFieldname & " = ? where recordid = ?"
-                                        getArchiveDataSet(l_strsql, m_strconnection, l_serialDataReader(intident), l_datareader("recordid")).Close()
+                                        getArchiveDataSet(l_strsql, m_strconnection, l_serialDataReader(intFieldIndex), l_datareader("recordid")).Close()
                                     End If
 
                                 End If
@@ -883,12 +877,12 @@ Public Class Common
         Try
 
 
-            Dim l_str1 As String
-            Dim l_str2 As String
+            Dim l_strPrefix3 As String
+            Dim l_strPrefix2 As String
 
-            l_str1 = UCase(Left(r_fldname, 3))
-            l_str2 = UCase(Left(r_fldname, 2))
-            If l_str1 = "FLD" Or l_str1 = "NUM" Or l_str1 = "MEM" Or l_str2 = "YN" Then
+            l_strPrefix3 = UCase(Left(r_fldname, 3))
+            l_strPrefix2 = UCase(Left(r_fldname, 2))
+            If l_strPrefix3 = "FLD" Or l_strPrefix3 = "NUM" Or l_strPrefix3 = "MEM" Or l_strPrefix2 = "YN" Then
                 Return True
             Else
                 Return False
@@ -911,8 +905,7 @@ Public Class Common
             For l_index = 0 To v_params.Length - 1
                 dbcmd.Parameters.Add(New System.Data.OleDb.OleDbParameter("@p" & l_index, v_params(l_index)))
             Next
-            Dim dblistdatareader As System.Data.OleDb.OleDbDataReader = dbcmd.ExecuteReader
-            Return dblistdatareader
+            Return dbcmd.ExecuteReader
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Carrying out SQL action against metadata", False)
         End Try
@@ -934,8 +927,7 @@ Public Class Common
             For l_index = 0 To v_params.Length - 1
                 dbcmd.Parameters.Add(New System.Data.OleDb.OleDbParameter("@p" & l_index, v_params(l_index)))
             Next
-            Dim dblistdatareader As System.Data.OleDb.OleDbDataReader = dbcmd.ExecuteReader(CommandBehavior.CloseConnection)
-            Return dblistdatareader
+            Return dbcmd.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Carrying out SQL action against archive database", False)
         End Try
@@ -954,7 +946,7 @@ Public Class Common
 
             l_strsql = "SELECT Fields.ScanImageFieldName, AppFormPages.ID_AppForm, Fields.QuestionText, XMLdocFields.XMLElementName, XMLdocFields.XMLParentage " & _
             " FROM (AppFormPages INNER JOIN Fields ON AppFormPages.ID_AppFormPage = Fields.ID_AppFormPage) INNER JOIN XMLdocFields ON Fields.ID_XMLDocField = XMLdocFields.ID_XMLDocField " & _
-            "WHERE (((AppFormPages.ID_AppForm)=" & CType(v_appformID, String) & "));"
+            "WHERE (((AppFormPages.ID_AppForm)=" & v_appformID & "));"
 
             ' Closing the returned reader also closes l_dbconn.
             Return New System.Data.OleDb.OleDbCommand(l_strsql, l_dbconn).ExecuteReader(CommandBehavior.CloseConnection)
@@ -999,7 +991,7 @@ Public Class Common
     Public Function GetFldnameGivenXMLInfo(ByVal v_XMLelementName As String, ByVal v_XMLParentage As String, ByVal v_idappform As Integer, ByRef r_dbconn As System.Data.OleDb.OleDbConnection) As String
         Try
             Dim l_dbdataReader As System.Data.OleDb.OleDbDataReader
-            Dim l_start As String
+            Dim l_fldname As String
             Try
 
                 ' The parameter order is template ID, element, parentage. Appending "" turns
@@ -1012,11 +1004,11 @@ Public Class Common
                 If l_dbdataReader.HasRows Then
 
 
-                    l_start = l_dbdataReader(0)
+                    l_fldname = l_dbdataReader(0)
 
                     l_dbdataReader.Close()
 
-                    Return l_start
+                    Return l_fldname
 
                 Else
 

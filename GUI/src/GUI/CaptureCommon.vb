@@ -103,7 +103,7 @@ Public Class CaptureCommon
             l_objXMLElementList = r_objResolutionXMLDoc.GetElementsByTagName(v_XMLElementname)
 
             Dim l_objXMLElement As Xml.XmlNode
-            Dim l_objXMLParentList As Xml.XmlNode
+            Dim l_objXMLAncestor As Xml.XmlNode
             ' Starting True means that when the element name is absent from the document,
             ' l_objXMLElement stays Nothing. The write below then throws and is logged as a
             ' mismatch.
@@ -112,15 +112,15 @@ Public Class CaptureCommon
             For l_intLoop As Integer = 0 To l_objXMLElementList.Count - 1
                 l_objXMLElement = l_objXMLElementList.Item(l_intLoop)
                 l_blnMatch = True
-                l_objXMLParentList = l_objXMLElement.ParentNode
+                l_objXMLAncestor = l_objXMLElement.ParentNode
 
                 'Check if the parent tree information matches.
-                For l_intAncesstorLoop As Integer = 0 To l_strArrayXMLAncestors.length - 1
-                    If l_strArrayXMLAncestors(l_intAncesstorLoop) <> "" Then
+                For l_intAncestorLoop As Integer = 0 To l_strArrayXMLAncestors.length - 1
+                    If l_strArrayXMLAncestors(l_intAncestorLoop) <> "" Then
                         'if the value "" then there's nothing left to check.
-                        If UCase(l_objXMLParentList.Name.ToString) = UCase(l_strArrayXMLAncestors(l_intAncesstorLoop)) Then
+                        If UCase(l_objXMLAncestor.Name) = UCase(l_strArrayXMLAncestors(l_intAncestorLoop)) Then
                             'If Matches parent then move up a parent
-                            l_objXMLParentList = l_objXMLParentList.ParentNode
+                            l_objXMLAncestor = l_objXMLAncestor.ParentNode
                         Else
                             'no match.
                             l_blnMatch = False
@@ -156,10 +156,10 @@ Public Class CaptureCommon
         Try
             l_objXMLElementList = r_objResolutionXMLDoc.GetElementsByTagName(r_elementname)
             For l_intLoop As Integer = 0 To l_objXMLElementList.Count - 1
-                If l_objXMLElementList.Item(l_intLoop).ParentNode.Name.ToString = r_parentName AndAlso _
-                l_objXMLElementList.Item(l_intLoop).ParentNode.ParentNode.Name.ToString = r_grandParentName AndAlso _
-                l_objXMLElementList.Item(l_intLoop).ParentNode.ParentNode.ParentNode.Name.ToString = r_GreatGrandParentName AndAlso _
-                l_objXMLElementList.Item(l_intLoop).ParentNode.ParentNode.ParentNode.ParentNode.Name.ToString = r_GreatGreatGrandParentName Then
+                If l_objXMLElementList.Item(l_intLoop).ParentNode.Name = r_parentName AndAlso _
+                l_objXMLElementList.Item(l_intLoop).ParentNode.ParentNode.Name = r_grandParentName AndAlso _
+                l_objXMLElementList.Item(l_intLoop).ParentNode.ParentNode.ParentNode.Name = r_GreatGrandParentName AndAlso _
+                l_objXMLElementList.Item(l_intLoop).ParentNode.ParentNode.ParentNode.ParentNode.Name = r_GreatGreatGrandParentName Then
                 l_objXMLElement = l_objXMLElementList.Item(l_intLoop)
                 l_objXMLElement.InnerText = v_valuetoInsert.ToString
                 End If
@@ -174,9 +174,9 @@ Public Class CaptureCommon
         Try
             l_objXMLElementList = r_objResolutionXMLDoc.GetElementsByTagName(r_elementname)
             For l_intLoop As Integer = 0 To l_objXMLElementList.Count - 1
-                If l_objXMLElementList.Item(l_intLoop).ParentNode.Name.ToString = r_parentName AndAlso _
-                l_objXMLElementList.Item(l_intLoop).ParentNode.ParentNode.Name.ToString = r_grandParentName AndAlso _
-                l_objXMLElementList.Item(l_intLoop).ParentNode.ParentNode.ParentNode.Name.ToString = r_GreatGrandParentName Then
+                If l_objXMLElementList.Item(l_intLoop).ParentNode.Name = r_parentName AndAlso _
+                l_objXMLElementList.Item(l_intLoop).ParentNode.ParentNode.Name = r_grandParentName AndAlso _
+                l_objXMLElementList.Item(l_intLoop).ParentNode.ParentNode.ParentNode.Name = r_GreatGrandParentName Then
                 l_objXMLElement = l_objXMLElementList.Item(l_intLoop)
                 l_objXMLElement.InnerText = v_valuetoInsert.ToString
                 End If
@@ -191,8 +191,8 @@ Public Class CaptureCommon
         Try
             l_objXMLElementList = r_objResolutionXMLDoc.GetElementsByTagName(r_elementname)
             For l_intLoop As Integer = 0 To l_objXMLElementList.Count - 1
-                If l_objXMLElementList.Item(l_intLoop).ParentNode.Name.ToString = r_parentName AndAlso _
-                l_objXMLElementList.Item(l_intLoop).ParentNode.ParentNode.Name.ToString = r_grandParentName Then
+                If l_objXMLElementList.Item(l_intLoop).ParentNode.Name = r_parentName AndAlso _
+                l_objXMLElementList.Item(l_intLoop).ParentNode.ParentNode.Name = r_grandParentName Then
                 l_objXMLElement = l_objXMLElementList.Item(l_intLoop)
                 l_objXMLElement.InnerText = v_valuetoInsert.ToString
                 End If
@@ -210,7 +210,7 @@ Public Class CaptureCommon
         Try
             l_objXMLElementList = r_objResolutionXMLDoc.GetElementsByTagName(r_elementname)
             For l_intLoop As Integer = 0 To l_objXMLElementList.Count - 1
-                If UCase(l_objXMLElementList.Item(l_intLoop).ParentNode.Name.ToString) = UCase(r_parentName) Then
+                If UCase(l_objXMLElementList.Item(l_intLoop).ParentNode.Name) = UCase(r_parentName) Then
                     l_objXMLElement = l_objXMLElementList.Item(l_intLoop)
                     l_objXMLElement.InnerText = v_valuetoInsert.ToString
                 End If
@@ -227,14 +227,14 @@ Public Class CaptureCommon
     ''' </summary>
     Public Shared Function PopulateFileAttachmentLeaves(ByRef r_ConnString As String, ByRef r_objDataReader As System.Data.OleDb.OleDbDataReader, ByVal v_objXMLdocument As Xml.XmlDocument, ByRef r_XMLFilename As String, ByVal v_apptype As String) As Boolean
         Dim m_objCheckConnection As OleDbConnection
-        Dim m_strCheckDocFilename, m_CABidentifier, m_strCABFileName As String
+        Dim m_strCheckDocFilename, m_strFileDescription As String
         Dim m_objCheck As Boolean
         Dim m_objCommand, m_objCheck2Command As OleDbCommand
         Dim m_objcheckDataReader As OleDbDataReader
         Dim m_objCheckConnection2 As OleDbConnection
         Dim m_objupdateTransaction As OleDbTransaction
         Dim m_nodeAppFormleaves As Xml.XmlNode
-        Dim l_strNewDocName, l_strErrorEmailLocation, l_strCABLocation As String
+        Dim l_strNewDocName As String
         Dim m_intNumOfRecordsAffected As Integer
         Try
             'Add leaves first.
@@ -252,8 +252,6 @@ Public Class CaptureCommon
             m_objCheck2Command.CommandType = CommandType.Text
             m_objCheck2Command.Parameters.AddWithValue("@serialnumber", r_objDataReader("serialnumber").ToString)
             m_objcheckDataReader = m_objCheck2Command.ExecuteReader
-            l_strErrorEmailLocation = System.Configuration.ConfigurationManager.AppSettings("Capture.EmailErrorLocation")
-            l_strCABLocation = System.Configuration.ConfigurationManager.AppSettings("Capture.CABARCDirectory")
 
             m_objCheck = True
             While m_objcheckDataReader.Read ' loop through all records and insert file attachment leaves for each record.
@@ -261,10 +259,9 @@ Public Class CaptureCommon
                 m_strCheckDocFilename = Configuration.ConfigurationManager.AppSettings("Capture.FileLocation") & m_objcheckDataReader("imagereference")
                 ' By argument position, mem01 becomes the attachment Description, the checked
                 ' image name becomes FileName and the cabfilename column becomes CABFilename.
-                m_CABidentifier = m_objcheckDataReader("mem01").ToString
+                m_strFileDescription = m_objcheckDataReader("mem01").ToString
                 ' GetFileName keeps only the text after the last path separator.
-                m_strCABFileName = Path.GetFileName(m_strCheckDocFilename)
-                l_strNewDocName = SAPApplication.CheckDocumentName(m_strCABFileName)
+                l_strNewDocName = SAPApplication.CheckDocumentName(Path.GetFileName(m_strCheckDocFilename))
 
                 If m_objCheck Then
                     'Set the filename. This ensures the word doc is picked up if required.
@@ -296,7 +293,7 @@ Public Class CaptureCommon
                     ' check above on the next row.
                     m_objCheckConnection2.Close()
                     Dim l_commonObject As New Common
-                    l_commonObject.addfileAttachmentLeavesPP(v_objXMLdocument, l_strNewDocName, m_CABidentifier, m_objcheckDataReader("cabfilename").ToString, v_apptype)
+                    l_commonObject.addfileAttachmentLeavesPP(v_objXMLdocument, l_strNewDocName, m_strFileDescription, m_objcheckDataReader("cabfilename").ToString, v_apptype)
                 End If
             End While
             m_objcheckDataReader.Close()
@@ -343,12 +340,10 @@ Public Class CaptureCommon
     ''' case-sensitively. A missing child is skipped silently.
     ''' </summary>
     Private Sub addnodevalue(ByVal v_nodename As String, ByRef r_node As Xml.XmlNode, ByVal v_nodevalue As String)
-        Dim l_node As Xml.XmlNode
-        Dim l_nodevalue As Xml.XmlNodeList
+        Dim l_nodeList As Xml.XmlNodeList
         Try
-            l_nodevalue = r_node.SelectNodes(v_nodename)
-            l_node = l_nodevalue.Item(0)
-            l_node.InnerText = v_nodevalue
+            l_nodeList = r_node.SelectNodes(v_nodename)
+            l_nodeList.Item(0).InnerText = v_nodevalue
         Catch
         End Try
     End Sub
@@ -357,15 +352,13 @@ Public Class CaptureCommon
     ''' nothing matches, the node is left unchanged and nothing is logged.
     ''' </summary>
     Private Sub addnodevaluePP(ByVal v_nodename As String, ByRef r_node As Xml.XmlNode, ByVal v_nodevalue As String)
-        Dim l_node As Xml.XmlNode
-        Dim l_nodevalue As Xml.XmlNodeList
+        Dim l_nodeList As Xml.XmlNodeList
         Dim m_intcnt As Integer
         Try
-            l_nodevalue = r_node.ChildNodes
-            For m_intcnt = 0 To l_nodevalue.Count - 1
-                If UCase(l_nodevalue.Item(m_intcnt).Name) = UCase(v_nodename) Then
-                    l_node = l_nodevalue.Item(m_intcnt)
-                    l_node.InnerText = v_nodevalue
+            l_nodeList = r_node.ChildNodes
+            For m_intcnt = 0 To l_nodeList.Count - 1
+                If UCase(l_nodeList.Item(m_intcnt).Name) = UCase(v_nodename) Then
+                    l_nodeList.Item(m_intcnt).InnerText = v_nodevalue
                     Exit Sub
                 End If
             Next
@@ -378,10 +371,10 @@ Public Class CaptureCommon
     ''' out-of-range index throws to the caller.
     ''' </summary>
     Public Sub deletenode(ByVal v_objXMLdocument As Xml.XmlDocument, ByVal v_nodename As String, ByRef r_index As Integer)
-        Dim l_nodevalue As Xml.XmlNode
-        l_nodevalue = v_objXMLdocument.GetElementsByTagName(v_nodename).Item(r_index)
-        l_nodevalue.RemoveAll()
-        l_nodevalue.ParentNode.RemoveChild(l_nodevalue)
+        Dim l_node As Xml.XmlNode
+        l_node = v_objXMLdocument.GetElementsByTagName(v_nodename).Item(r_index)
+        l_node.RemoveAll()
+        l_node.ParentNode.RemoveChild(l_node)
     End Sub
     ''' <summary>
     ''' Each call deep-clones whichever FileAttachment is first in document order, appends the copy
@@ -436,9 +429,7 @@ Public Class CaptureCommon
     ''' </summary>
     Private Function formatRefNo(ByVal v_serialnumber As String) As String
         'EPC Ref No format is DC-00000001
-        Dim l_DCref As String
-        l_DCref = "DC-" + v_serialnumber.PadLeft(8, "0"c)
-        Return l_DCref
+        Return "DC-" + v_serialnumber.PadLeft(8, "0"c)
     End Function
 
     ''' <summary>
@@ -498,7 +489,7 @@ Public Class CaptureCommon
     Public Function GetFileDescription(ByVal v_objdatareader As OleDb.OleDbDataReader, Optional ByVal v_fieldname As String = "description") As String
         Try
             Dim l_value As String = ""
-            Dim l_tempField As String = v_objdatareader("templateID")
+            Dim l_templateID As String = v_objdatareader("templateID")
             Try
                 If IsDBNull(v_objdatareader(v_fieldname)) Then
                     l_value = ""
@@ -520,7 +511,7 @@ Public Class CaptureCommon
     ''' returns "".
     ''' </summary>
     Public Function GetApplicationFormInfo(ByRef r_templateID As String, ByRef r_fieldname As String) As String
-        Dim l_strincremented, l_strSQL As String
+        Dim l_strValue, l_strSQL As String
         Dim l_dbconn As OleDbConnection
         Dim l_objCommand As OleDbCommand
         Dim l_objDataReader As OleDbDataReader
@@ -533,10 +524,10 @@ Public Class CaptureCommon
             l_objCommand.Parameters.AddWithValue("@templateid", r_templateID)
             l_objDataReader = l_objCommand.ExecuteReader
             l_objDataReader.Read()
-            l_strincremented = l_objDataReader(0)
+            l_strValue = l_objDataReader(0)
 
             l_dbconn.Close()
-            Return l_strincremented
+            Return l_strValue
         Catch ex As Exception
             If l_dbconn IsNot Nothing Then l_dbconn.Close()
             ResolutionError.detailedError(ex.Message, "Getting application form information", False)
@@ -549,7 +540,6 @@ Public Class CaptureCommon
     ''' text '1'. When no such row exists it returns the fixed "10001"; an error returns Nothing.
     ''' </summary>
     Public Function GetmasterTemplateID(ByRef r_templateID As Integer) As String
-        Dim l_strtemplate As String
         Dim l_dbconn As OleDbConnection
         Try
             l_dbconn = MakeMetaDataConnection()
@@ -563,8 +553,7 @@ Public Class CaptureCommon
             l_objDataReader = l_objCommand.ExecuteReader
             l_objDataReader.Read()
             If l_objDataReader.HasRows Then
-                l_strtemplate = l_objDataReader(0)
-                Return l_strtemplate
+                Return l_objDataReader(0)
             Else
                 Return "10001"
             End If
@@ -588,7 +577,7 @@ Public Class CaptureCommon
         Dim v_singletemplateID, m_strArchiveSQL As String
         Dim m_objArchiveRS As OleDbDataReader
         Dim m_objTargetRS As OleDbDataReader
-        Dim m_intFieldcount As Integer
+        Dim m_intFieldIndex As Integer
         Dim m_objtargetReadingRS As OleDbDataReader
         Dim m_blnupdateField As Boolean
         Dim m_strfieldname As String
@@ -600,13 +589,13 @@ Public Class CaptureCommon
             For l_intTemplateLoop = 0 To m_strTemplateidarray.Length - 1
                 v_singletemplateID = m_strTemplateidarray(l_intTemplateLoop)
                 'For each form read in the unconsolidated Records.
-                m_strArchiveSQL = "select serialnumber,recordid from archive where consolidated = 0 and templateid = '" & v_singletemplateID.ToString.Replace("'", "''") & "'"
+                m_strArchiveSQL = "select serialnumber,recordid from archive where consolidated = 0 and templateid = '" & v_singletemplateID.Replace("'", "''") & "'"
                 ' Each getArchiveDataSet call opens its own connection, which is what lets these
                 ' three readers be open at once.
                 m_objArchiveRS = getArchiveDataSet(m_strArchiveSQL, m_strconnection)
                 'Read a record in the tasks table
                 While m_objArchiveRS.Read
-                    m_strArchiveSQL = "select * from archive where serialnumber = '" & m_objArchiveRS("serialnumber").ToString.Replace("'", "''") & "' and templateid <> '" & v_singletemplateID.ToString.Replace("'", "''") & "'"
+                    m_strArchiveSQL = "select * from archive where serialnumber = '" & m_objArchiveRS("serialnumber").ToString.Replace("'", "''") & "' and templateid <> '" & v_singletemplateID.Replace("'", "''") & "'"
                     m_objTargetRS = getArchiveDataSet(m_strArchiveSQL, m_strconnection)
                     'Open the target database for all other records.
                     While m_objTargetRS.Read
@@ -616,20 +605,20 @@ Public Class CaptureCommon
                         m_objtargetReadingRS.Read()
 
                         'compare all the fields matching on a field per field basis
-                        For m_intFieldcount = 0 To m_objtargetReadingRS.FieldCount - 1 ' Loop through all other record fields
-                            m_strfieldname = m_objtargetReadingRS.GetName(m_intFieldcount)
+                        For m_intFieldIndex = 0 To m_objtargetReadingRS.FieldCount - 1 ' Loop through all other record fields
+                            m_strfieldname = m_objtargetReadingRS.GetName(m_intFieldIndex)
                             If checkfieldname(m_strfieldname) Then
                                 ' Only fields with prefixes accepted by checkfieldname are
                                 ' considered. NULLs, and NUM fields holding 0, count as empty.
-                                If Not IsDBNull(m_objtargetReadingRS(m_intFieldcount)) Then  'skip NULL fields
+                                If Not IsDBNull(m_objtargetReadingRS(m_intFieldIndex)) Then  'skip NULL fields
                                     m_blnupdateField = True
-                                    If UCase(Left(m_strfieldname, 3)) = "NUM" AndAlso m_objtargetReadingRS(m_intFieldcount) = 0 Then
+                                    If UCase(Left(m_strfieldname, 3)) = "NUM" AndAlso m_objtargetReadingRS(m_intFieldIndex) = 0 Then
                                         m_blnupdateField = False
                                     End If
                                     If m_blnupdateField = True Then
                                         m_strArchiveSQL = "update archive set " & m_strfieldname & " = ? where recordid = ?"
                                         Dim l_objUpdateCommand As New OleDbCommand(m_strArchiveSQL, m_objUpdateConnection)
-                                        l_objUpdateCommand.Parameters.AddWithValue("?", m_objtargetReadingRS(m_intFieldcount))
+                                        l_objUpdateCommand.Parameters.AddWithValue("?", m_objtargetReadingRS(m_intFieldIndex))
                                         l_objUpdateCommand.Parameters.AddWithValue("?", m_objArchiveRS("recordid"))
                                         l_objUpdateCommand.ExecuteNonQuery()
                                     End If
@@ -653,8 +642,7 @@ Public Class CaptureCommon
     ''' DBNull, and a Double equal to 0, give False.
     ''' </summary>
     Private Function checkfieldvalue(ByRef r_type As Type, ByRef r_value As String) As Boolean
-        Dim l_strdatatype As String = UCase(r_type.FullName)
-        Select Case l_strdatatype
+        Select Case UCase(r_type.FullName)
             Case "SYSTEM.DBNULL"
                 Return False
             Case "SYSTEM.DOUBLE"
@@ -671,11 +659,11 @@ Public Class CaptureCommon
     ''' when it is shorter than the prefix. An error returns False.
     ''' </summary>
     Private Function checkfieldname(ByRef r_fldname As String) As Boolean
-        Dim l_csharacters, l_3characters As String
+        Dim l_strPrefix2, l_strPrefix3 As String
         Try
-            l_3characters = UCase(Left(r_fldname, 3))
-            l_csharacters = UCase(Left(r_fldname, 2))
-            If l_3characters = "FLD" Or l_3characters = "NUM" Or l_3characters = "MEM" Or l_csharacters = "YN" Then
+            l_strPrefix3 = UCase(Left(r_fldname, 3))
+            l_strPrefix2 = UCase(Left(r_fldname, 2))
+            If l_strPrefix3 = "FLD" Or l_strPrefix3 = "NUM" Or l_strPrefix3 = "MEM" Or l_strPrefix2 = "YN" Then
                 Return True
             Else
                 Return False
@@ -695,8 +683,7 @@ Public Class CaptureCommon
         Try
             Dim l_objCommand As OleDbCommand = New OleDbCommand(r_strsql, r_dbconn)
             l_objCommand.CommandType = CommandType.Text
-            Dim l_objDataReader As OleDbDataReader = l_objCommand.ExecuteReader(v_behaviour)
-            Return l_objDataReader
+            Return l_objCommand.ExecuteReader(v_behaviour)
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Carrying out SQL action against metadata", False)
             Return Nothing
@@ -713,8 +700,7 @@ Public Class CaptureCommon
             Dim l_dbconn As OleDbConnection = MakeArchiveDataConnection(r_connstring)
             Dim l_objCommand As OleDbCommand = New OleDbCommand(r_strsql, l_dbconn)
             l_objCommand.CommandType = CommandType.Text
-            Dim l_objDataReader As OleDbDataReader = l_objCommand.ExecuteReader(CommandBehavior.CloseConnection)
-            Return l_objDataReader
+            Return l_objCommand.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
             ResolutionError.detailedError(ex.Message, "Carrying out SQL action against archive database", False)
             Return Nothing
@@ -729,7 +715,6 @@ Public Class CaptureCommon
     ''' </summary>
     Private Function GetWrapperQuestions(ByVal v_appformID As Integer) As OleDbDataReader
         Try
-            Dim l_strFilterFldListSpaced As String = ""
             'This module carries out the necessary SQL for a given template.
             'For each application type, we'll loop through the xmlDocsFields table, applying the specific values
             Dim l_dbconn As OleDbConnection = MakeMetaDataConnection()

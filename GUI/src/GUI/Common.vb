@@ -103,11 +103,11 @@ Public Class Common
                          ByVal v_parentage As String) As Boolean
 
 
-        Dim pIndex As String(), inner, outer As Integer
+        Dim ancestorNames As String(), inner, outer As Integer
         Dim match As Boolean
         Dim nodeNeeded As XmlNode
         Dim m_objNodeInnerList As XmlNodeList
-        Dim part As XmlNode
+        Dim ancestor As XmlNode
 
         Try
 
@@ -115,7 +115,7 @@ Public Class Common
             ' empty last piece, which is skipped below. For example,
             ' "AddressInfo|PreviousAddress|" requires the parent to be AddressInfo and the
             ' grandparent to be PreviousAddress.
-            pIndex = v_parentage.Split("|")
+            ancestorNames = v_parentage.Split("|")
 
             m_objNodeInnerList = r_objResolutionXMLDoc.GetElementsByTagName(v_XMLElementname)
 
@@ -124,17 +124,17 @@ Public Class Common
                 nodeNeeded = m_objNodeInnerList.Item(outer)
 
                 match = True
-                part = nodeNeeded.ParentNode
-                For inner = 0 To pIndex.Length - 1
+                ancestor = nodeNeeded.ParentNode
+                For inner = 0 To ancestorNames.Length - 1
 
-                    If pIndex(inner) <> "" Then
+                    If ancestorNames(inner) <> "" Then
 
 
-                        ' Ancestor names compare case-insensitively. After a mismatch, part stops
+                        ' Ancestor names compare case-insensitively. After a mismatch, ancestor stops
                         ' moving up, so the later pieces are compared against the same node and
                         ' match stays False.
-                        If UCase(part.Name.ToString) = UCase(pIndex(inner)) Then
-                            part = part.ParentNode
+                        If UCase(ancestor.Name) = UCase(ancestorNames(inner)) Then
+                            ancestor = ancestor.ParentNode
                         Else
                             match = False
                         End If
@@ -190,10 +190,10 @@ Public Class Common
                 ' Every element with matching ancestry is set, not just the first. An element with
                 ' too few ancestors throws and ends the loop, and elements already set keep their
                 ' new values.
-                If m_objNodeList.Item(m_intIndex).ParentNode.Name.ToString = r_parentName _
-                AndAlso m_objNodeList.Item(m_intIndex).ParentNode.ParentNode.Name.ToString = r_grandParentName _
-                AndAlso m_objNodeList.Item(m_intIndex).ParentNode.ParentNode.ParentNode.Name.ToString = r_GreatGrandParentName _
-                AndAlso m_objNodeList.Item(m_intIndex).ParentNode.ParentNode.ParentNode.ParentNode.Name.ToString = r_GreatGreatGrandParentName _
+                If m_objNodeList.Item(m_intIndex).ParentNode.Name = r_parentName _
+                AndAlso m_objNodeList.Item(m_intIndex).ParentNode.ParentNode.Name = r_grandParentName _
+                AndAlso m_objNodeList.Item(m_intIndex).ParentNode.ParentNode.ParentNode.Name = r_GreatGrandParentName _
+                AndAlso m_objNodeList.Item(m_intIndex).ParentNode.ParentNode.ParentNode.ParentNode.Name = r_GreatGreatGrandParentName _
                 Then
                     m_objNode = m_objNodeList.Item(m_intIndex)
                     m_objNode.InnerText = v_valuetoInsert.ToString
@@ -224,9 +224,9 @@ Public Class Common
 
             For m_intIndex = 0 To m_objNodeList.Count - 1
 
-                If m_objNodeList.Item(m_intIndex).ParentNode.Name.ToString = r_parentName _
-                AndAlso m_objNodeList.Item(m_intIndex).ParentNode.ParentNode.Name.ToString = r_grandParentName _
-                AndAlso m_objNodeList.Item(m_intIndex).ParentNode.ParentNode.ParentNode.Name.ToString = r_GreatGrandParentName _
+                If m_objNodeList.Item(m_intIndex).ParentNode.Name = r_parentName _
+                AndAlso m_objNodeList.Item(m_intIndex).ParentNode.ParentNode.Name = r_grandParentName _
+                AndAlso m_objNodeList.Item(m_intIndex).ParentNode.ParentNode.ParentNode.Name = r_GreatGrandParentName _
                 Then
                     m_objNode = m_objNodeList.Item(m_intIndex)
                     m_objNode.InnerText = v_valuetoInsert.ToString
@@ -256,8 +256,8 @@ Public Class Common
 
             For m_intIndex = 0 To m_objNodeList.Count - 1
 
-                If m_objNodeList.Item(m_intIndex).ParentNode.Name.ToString = r_parentName _
-                AndAlso m_objNodeList.Item(m_intIndex).ParentNode.ParentNode.Name.ToString = r_grandParentName _
+                If m_objNodeList.Item(m_intIndex).ParentNode.Name = r_parentName _
+                AndAlso m_objNodeList.Item(m_intIndex).ParentNode.ParentNode.Name = r_grandParentName _
                 Then
                     m_objNode = m_objNodeList.Item(m_intIndex)
                     m_objNode.InnerText = v_valuetoInsert.ToString
@@ -288,7 +288,7 @@ Public Class Common
             For m_intIndex = 0 To m_objNodeList.Count - 1
                 ' Here the parent name compares case-insensitively, and every element under a
                 ' matching parent receives the value.
-                If UCase(m_objNodeList.Item(m_intIndex).ParentNode.Name.ToString) = UCase(r_parentName) Then
+                If UCase(m_objNodeList.Item(m_intIndex).ParentNode.Name) = UCase(r_parentName) Then
                     m_objNode = m_objNodeList.Item(m_intIndex)
                     m_objNode.InnerText = v_valuetoInsert.ToString
                 End If
@@ -321,7 +321,7 @@ Public Class Common
 
             objConnectionForUpdates.ConnectionString = r_ConnString
 
-            Dim m_strSQLstmt, m_strDSPcabfilepath, m_strFilename, m_UID, m_strCheckFileName, m_elementname, m_parentName As String
+            Dim m_strSQLstmt, m_strFilename, m_strFileDescription, m_strCheckFileName As String
             Dim m_objCommand As OleDbCommand
             Dim m_objDatareader As OleDbDataReader
 
@@ -333,8 +333,6 @@ Public Class Common
             m_objDatareader = m_objCommand.ExecuteReader()
 
 
-            Dim m_strCABARCdirectory = Configuration.ConfigurationSettings.AppSettings.Get("Capture.EmailErrorLocation")
-            Dim m_strDSPbarcodeDirectory As String = Configuration.ConfigurationSettings.AppSettings.Get("Capture.CABARCDirectory")
 
             Dim v_first As Boolean
 
@@ -346,11 +344,10 @@ Public Class Common
                 ' a path separator. Otherwise GetFileName below returns the last folder name
                 ' joined to imagereference.
                 m_strFilename = Configuration.ConfigurationSettings.AppSettings("Capture.FileLocation") & m_objDatareader.Item("imagereference")
-                m_UID = m_objDatareader.Item("mem01").ToString
+                m_strFileDescription = m_objDatareader.Item("mem01").ToString
                 'Return only the file name and extension
                 'with No file paths in addition.
-                Dim fileName As String = Path.GetFileName(m_strFilename)
-                m_strCheckFileName = SAPApplication.CheckDocumentName(fileName)
+                m_strCheckFileName = SAPApplication.CheckDocumentName(Path.GetFileName(m_strFilename))
 
                 ' v_first is set only before the loop, so every archive row of the serial number
                 ' gets the update and an attachment entry.
@@ -362,17 +359,17 @@ Public Class Common
                         "where recordid = ?"
 
                     'make behind the scenes copy by updating file name with CheckFileName
-                    Dim m_objBesl As OleDbCommand
+                    Dim m_objUpdateCommand As OleDbCommand
 
                     Dim m_objTrans As OleDbTransaction
                     m_objTrans = objConnectionForUpdates.BeginTransaction(IsolationLevel.ReadCommitted)
-                    m_objBesl = New OleDbCommand(m_strSQLstmt, objConnectionForUpdates, m_objTrans)
-                    m_objBesl.CommandType = CommandType.Text
+                    m_objUpdateCommand = New OleDbCommand(m_strSQLstmt, objConnectionForUpdates, m_objTrans)
+                    m_objUpdateCommand.CommandType = CommandType.Text
                     ' The filename column receives the full path built from Capture.FileLocation
                     ' and imagereference. Only the checked bare name goes into the XML.
-                    m_objBesl.Parameters.AddWithValue("?", m_strFilename)
-                    m_objBesl.Parameters.AddWithValue("?", m_objDatareader.Item("recordid"))
-                    Dim m_rowsAffected As Integer = m_objBesl.ExecuteNonQuery()
+                    m_objUpdateCommand.Parameters.AddWithValue("?", m_strFilename)
+                    m_objUpdateCommand.Parameters.AddWithValue("?", m_objDatareader.Item("recordid"))
+                    Dim m_rowsAffected As Integer = m_objUpdateCommand.ExecuteNonQuery()
 
                     ' recordid is expected to select one row. More than one rolls back and shows a
                     ' message, but the attachment below is still added. Zero rows commits with
@@ -385,7 +382,7 @@ Public Class Common
 
                     End If
 
-                    m_objBesl.Dispose()
+                    m_objUpdateCommand.Dispose()
 
                     ' The connection is closed after each row, which is why it is reopened at the
                     ' top of this block.
@@ -397,7 +394,7 @@ Public Class Common
                     ' addfileAttachmentLeavesPP is an instance method.
                     m_comm = New GUI.Common
                     ' The mem01 value of the archive row becomes the attachment Description.
-                    m_comm.addfileAttachmentLeavesPP(v_objXMLdocument, m_strCheckFileName, m_UID, m_objDatareader.Item("cabfilename").ToString, v_apptype)
+                    m_comm.addfileAttachmentLeavesPP(v_objXMLdocument, m_strCheckFileName, m_strFileDescription, m_objDatareader.Item("cabfilename").ToString, v_apptype)
 
                 End If
 
@@ -477,8 +474,7 @@ Public Class Common
             ' case-sensitive name match. A missing child throws and is swallowed, so the remaining
             ' calls still run.
             Dim nodelist As XmlNodeList = r_node.SelectNodes(v_nodename)
-            Dim tmpNode As XmlNode = nodelist.Item(0)
-            tmpNode.InnerText = v_nodevalue
+            nodelist.Item(0).InnerText = v_nodevalue
 
         Catch ex As Exception
 
@@ -497,8 +493,7 @@ Public Class Common
             ' match. A name with no match leaves the node unchanged, and any error is swallowed.
             For m_intcnt = 0 To nodelist.Count - 1
                 If UCase(nodelist.Item(m_intcnt).Name) = UCase(v_nodename) Then
-                    Dim tmpNode As XmlNode = nodelist.Item(m_intcnt)
-                    tmpNode.InnerText = v_nodevalue
+                    nodelist.Item(m_intcnt).InnerText = v_nodevalue
                     Exit Sub
                 End If
             Next
@@ -601,14 +596,11 @@ Public Class Common
     End Sub
     Private Function formatRefNo(ByVal v_serialnumber As String) As String
 
-        Dim m_lngThisSerialNo As String = v_serialnumber
-        Dim m_strRefNumber As String
 
         ' Example: "1234" gives "DC-00001234". PadLeft never truncates, so "123456789" gives
         ' "DC-123456789".
-        m_strRefNumber = "DC-" & m_lngThisSerialNo.PadLeft(8, "0"c)
 
-        Return m_strRefNumber
+        Return "DC-" & v_serialnumber.PadLeft(8, "0"c)
 
     End Function
 
@@ -741,14 +733,13 @@ Public Class Common
         Dim m_objMetaDataConn As OleDbConnection
         Dim m_objMetaDataReader As OleDbDataReader
         Dim m_objCommand As OleDbCommand
-        Dim m_templateID As String
         Dim m_strSQLstring As String
 
 
         Try
             m_objMetaDataConn = MakeMetaDataConnection()
             ' The Integer is wrapped in quotes, so templateid and pagenumber are compared as text.
-            m_strSQLstring = "select templateid from appformpages where id_appform = (select id_appform from appformpages where templateid='" & CStr(r_templateID) & "') and pagenumber='1'"
+            m_strSQLstring = "select templateid from appformpages where id_appform = (select id_appform from appformpages where templateid='" & r_templateID & "') and pagenumber='1'"
             m_objCommand = New OleDbCommand(m_strSQLstring, m_objMetaDataConn)
             m_objCommand.CommandType = CommandType.Text
             m_objMetaDataReader = m_objCommand.ExecuteReader()
@@ -757,8 +748,7 @@ Public Class Common
             ' "10001" is returned when the form has no page 1, and "" on error, so callers see
             ' three kinds of result.
             If m_objMetaDataReader.HasRows = True Then
-                m_templateID = m_objMetaDataReader.Item(0)
-                Return m_templateID
+                Return m_objMetaDataReader.Item(0)
             Else
                 'if no form then the wrapper page id is reported
                 'This should be "standard" in the metadata
@@ -777,7 +767,7 @@ Public Class Common
     End Function
     Public Function consolidate(ByVal m_strconnection As String) As Boolean
 
-        Dim m_templateID As Object
+        Dim m_templateIDs As Object
         Dim v_templateID As String
         Dim m_allrecords, m_otherrecords, v_archiverecord As OleDbDataReader
         Dim i, j As Integer
@@ -785,19 +775,19 @@ Public Class Common
         Dim l_fldname As String
         ' Capture.templateIDs holds template IDs separated by "||". For example, "A||B" processes
         ' template A, then template B.
-        m_templateID = Split(Configuration.ConfigurationSettings.AppSettings("Capture.templateIDs"), "||")
+        m_templateIDs = Split(Configuration.ConfigurationSettings.AppSettings("Capture.templateIDs"), "||")
 
         Try
-            For i = 0 To m_templateID.length - 1
+            For i = 0 To m_templateIDs.length - 1
 
                 'Template ID needs to be answer format since 
                 'string manipulation in below sql statement results in changes to Template ID.
-                v_templateID = m_templateID(i)
+                v_templateID = m_templateIDs(i)
 
                 m_strsql = "select serialnumber,recordid from archive where consolidated = 0 and templateid = ?"
 
                 'collect latest proposals for each serial number.
-                m_allrecords = getArchiveDataSet(m_strsql, m_strconnection, v_templateID.ToString)
+                m_allrecords = getArchiveDataSet(m_strsql, m_strconnection, v_templateID)
 
                 ' Each unconsolidated record of this template is paired with every record of the
                 ' same serial number under another template. Each getArchiveDataSet call opens its
@@ -808,7 +798,7 @@ Public Class Common
                       " and templateid <> ?"
 
                     'collectall other proposals for above serial numbers
-                    m_otherrecords = getArchiveDataSet(m_strsql, m_strconnection, m_allrecords("serialnumber").ToString(), v_templateID.ToString)
+                    m_otherrecords = getArchiveDataSet(m_strsql, m_strconnection, m_allrecords("serialnumber").ToString(), v_templateID)
 
                     While m_otherrecords.Read()
                         'collect the row for other templateID
@@ -881,15 +871,15 @@ Public Class Common
 
             'check bubble up rules on field
             'Field should only be updated if name starts with FLD, NUM, MEM or YN
-            Dim m_mini, m_start_prefix As String
+            Dim l_strPrefix3, l_strPrefix2 As String
 
             ' This is a case-insensitive prefix test: "fld12" and "YNsigned" pass, while
             ' "description" fails. Left returns the whole string when it is shorter, so a column
             ' named just "YN" passes.
-            m_mini = UCase(Left(r_fldname, 3))
-            m_start_prefix = UCase(Left(r_fldname, 2))
+            l_strPrefix3 = UCase(Left(r_fldname, 3))
+            l_strPrefix2 = UCase(Left(r_fldname, 2))
 
-            If m_mini = "FLD" Or m_mini = "NUM" Or m_mini = "MEM" Or m_start_prefix = "YN" Then
+            If l_strPrefix3 = "FLD" Or l_strPrefix3 = "NUM" Or l_strPrefix3 = "MEM" Or l_strPrefix2 = "YN" Then
                 Return True
             Else
                 Return False
