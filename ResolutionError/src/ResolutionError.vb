@@ -4,15 +4,15 @@ Imports Resolution.Common
 Public Class ResolutionError
 
     ''' <summary>
-    ''' Shows the error when Resolution.Verbose or r_OverideVerbose is on, then always logs it. The
+    ''' Shows the error when Resolution.Verbose or v_OverrideVerbose is on, then always logs it. The
     ''' result is never set, so callers get Nothing.
     ''' </summary>
-    Public Shared Function detailedError(ByVal Msg As String, ByVal where As String, Optional ByVal r_OverideVerbose As Boolean = False) As Object
+    Public Shared Function detailedError(ByVal Msg As String, ByVal where As String, Optional ByVal v_OverrideVerbose As Boolean = False) As Object
         '****************************************
         'discription:   Handles all Module errors and the writing of errors to the errlog.
         '****************************************
 
-        Dim l_logging As Boolean
+        Dim l_verbose As Boolean
         Dim l_logfilelocation As String
         Dim l_systemname As String
         Dim o_error As Object
@@ -21,13 +21,13 @@ Public Class ResolutionError
         Try
             ' Any setting that fails Boolean conversion lands in the Catch, which turns the dialog
             ' on.
-            l_logging = AppSettings.Item("Resolution.Verbose")
+            l_verbose = AppSettings.Item("Resolution.Verbose")
         Catch
-            l_logging = True
+            l_verbose = True
         End Try
 
         ''if on screen mode is on then build a message box
-        If l_logging Or r_OverideVerbose Then
+        If l_verbose Or v_OverrideVerbose Then
             l_frmerror = New DisplayError
             l_frmerror.LblWhereErrorOccured.Text = where
             l_frmerror.LblDetailedErrorMsg.Text = Msg

@@ -7,7 +7,7 @@ Public Class ResolutionError
     ''' Shows the details dialog when verbose mode is on or forced, then always appends the message
     ''' to the error log, whether or not the dialog was shown.
     ''' </summary>
-    Public Shared Sub detailedError(ByVal Msg As String, ByVal where As String, Optional ByVal r_OverideVerbose As Boolean = False)
+    Public Shared Sub detailedError(ByVal Msg As String, ByVal where As String, Optional ByVal v_OverrideVerbose As Boolean = False)
         'verbose mode is set to true o implemented
         Dim l_Verbose As Boolean
         Try
@@ -17,7 +17,7 @@ Public Class ResolutionError
             l_Verbose = True
         End Try
 
-        If l_Verbose = True Or r_OverideVerbose Then
+        If l_Verbose = True Or v_OverrideVerbose Then
             Dim Disp As New DisplayError
             Disp.LblWhereErrorOccured.Text = where
             Disp.LblDetailedErrorMsg.Text = Msg

@@ -319,7 +319,7 @@ Namespace GUI
 
                 Dim objApplicationDetailsNode As XmlNode
 
-                objApplicationDetailsNode = GetApplicationDeailsNode(r_objProcessXML, v_strXMLTag)
+                objApplicationDetailsNode = GetApplicationDetailsNode(r_objProcessXML, v_strXMLTag)
 
                 If objApplicationDetailsNode IsNot Nothing Then
                     If IsProcessEmptyDate(Me.ApplicationDetails(v_strXMLTag)) Then
@@ -341,14 +341,14 @@ Namespace GUI
 
             Try
                 ' Only a "Details" element that is a direct child of the root is found. If it is
-                ' missing, GetApplicationDeailsNode gets Nothing and date formatting is skipped
+                ' missing, GetApplicationDetailsNode gets Nothing and date formatting is skipped
                 ' without error.
                 Return v_objProcessXML.DocumentElement.SelectSingleNode("Details")
             Catch
                 Return Nothing
             End Try
         End Function
-        Private Function GetApplicationDeailsNode(v_objProcessXML As Xml.XmlDocument, v_strXMLTag As String) As XmlNode
+        Private Function GetApplicationDetailsNode(v_objProcessXML As Xml.XmlDocument, v_strXMLTag As String) As XmlNode
 
             Try
                 Return GetDetailsNode(v_objProcessXML).SelectSingleNode(v_strXMLTag)
@@ -378,11 +378,11 @@ Namespace GUI
         End Function
         Private Function DocumentsTable() As DataTable
             Try
-                Dim objRibbonItemDataTable As DataTable
+                Dim objDocumentsDataTable As DataTable
 
-                objRibbonItemDataTable = m_objProcessXMLDataSet.Tables(SchemaDocumentElement)
+                objDocumentsDataTable = m_objProcessXMLDataSet.Tables(SchemaDocumentElement)
 
-                Return objRibbonItemDataTable
+                Return objDocumentsDataTable
 
             Catch ex As Exception
                 ErrorMessage = ex.ToString
@@ -395,11 +395,11 @@ Namespace GUI
         ''' </summary>
         Private Function ProcessTable() As DataTable
             Try
-                Dim objRibbonItemDataTable As DataTable
+                Dim objDocumentsDataTable As DataTable
 
-                objRibbonItemDataTable = m_objProcessXMLDataSet.Tables(SchemaDocumentElement)
+                objDocumentsDataTable = m_objProcessXMLDataSet.Tables(SchemaDocumentElement)
 
-                Return objRibbonItemDataTable
+                Return objDocumentsDataTable
 
             Catch ex As Exception
                 ErrorMessage = ex.ToString
@@ -419,7 +419,7 @@ Namespace GUI
                 m_objProcessXMLDataSet = New DataSet
 
                 m_objProcessXMLDataSet.ReadXmlSchema(m_strProcessXMLSchema)
-                ' The unprefixed XPath lookups in GetDetailsNode and GetApplicationDeailsNode
+                ' The unprefixed XPath lookups in GetDetailsNode and GetApplicationDetailsNode
                 ' match only elements in no namespace.
                 m_objProcessXMLDataSet.Namespace = ""
 
@@ -512,8 +512,7 @@ Namespace GUI
                 Try
                     ' CStr of DBNull throws, so an unset detail reads as "". An unknown tag or a
                     ' missing row also gives "".
-                    Dim strValue As String = CStr(ApplicationDetailsDataRow()(v_strXMLTag)).Trim
-                    Return strValue.Trim
+                    Return CStr(ApplicationDetailsDataRow()(v_strXMLTag)).Trim
                 Catch ex As Exception
                     Return ""
                 End Try
@@ -642,8 +641,7 @@ Namespace GUI
         Public ReadOnly Property DocumentCount() As Integer
             Get
                 Try
-                    Dim intCount = DocumentsTable.Rows.Count
-                    Return intCount
+                    Return DocumentsTable.Rows.Count
                 Catch ex As Exception
                     ErrorMessage = ex.ToString
                     ' -1 means the documents table could not be reached. 0 means it has no rows.
